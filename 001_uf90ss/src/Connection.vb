@@ -256,7 +256,7 @@ Public Class Connection
             If infilename = "" Then
                 infilename = "dat"
             End If
-            infilename = TempFolder & "\" & Guid.NewGuid.ToString & "." & infilename
+            infilename = TempFolder & Guid.NewGuid.ToString & "." & infilename
 
             'Now write the data into the input file
 
@@ -264,9 +264,9 @@ Public Class Connection
 
             'The output file could be temporary.  Let's build a name for it
             If multiple Then
-                outfilename = TempFolder & "\" & Guid.NewGuid.ToString & "-%d." & outfile
+                outfilename = TempFolder & Guid.NewGuid.ToString & "-%d." & outfile
             Else
-                outfilename = TempFolder & "\" & Guid.NewGuid.ToString & "." & outfile
+                outfilename = TempFolder & Guid.NewGuid.ToString & "." & outfile
             End If
 
             'Make sure the template does not contain redirection.
@@ -283,9 +283,9 @@ Public Class Connection
             End If
 
             'Swap in the tokens for the command line arguments
+            template = template.Replace("%d", Depth.ToString)   'depth
             template = template.Replace("%i", infilename)
             template = template.Replace("%o", outfilename)
-            template = template.Replace("%d", Depth.ToString)   'depth
             template = template.Replace("%x", width.ToString)   'x dimension
             template = template.Replace("%y", height.ToString)  'y dimension
             template = template.Replace("%r", units.ToString)
@@ -969,7 +969,7 @@ Public Class Connection
                             row = row & ColumnSeperator
                         Else
                             Try
-                                row += oField.Value + ColumnSeperator
+                                row += oField.Value & ColumnSeperator
                             Catch ex As Exception
                                 row += ColumnSeperator
                             End Try

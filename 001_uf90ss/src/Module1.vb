@@ -189,6 +189,7 @@ Public Module Module1
         If ArgExists("restart") Then
             StopServer()
             StartServer()
+            Application.Run(FormMain)
             Exit Sub
         End If
 
@@ -286,7 +287,7 @@ Public Module Module1
             If InStr(dlm, c) > 0 Then c = Left(dlm, 1)
 
             Select Case c
-                Case dlm
+                Case Left(dlm, 1)
                     If instring Or iscomplex Then
                         itemname = itemname & c
                     Else
@@ -688,6 +689,8 @@ Public Module Module1
             ' The module name check keeps a reused PID belonging to another program from counting;
             ' access errors or an exited process give False.
             If p.MainModule.ModuleName = "uf90ss.exe" Then Return True
+            ' Under Mono the main module is the runtime, so the command line names the program.
+            If GetFile("/proc/" & PID & "/cmdline").Contains("uf90ss.exe") Then Return True
         Catch ex As Exception
         End Try
 

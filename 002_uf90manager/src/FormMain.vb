@@ -169,7 +169,7 @@ Public Class FormMain
     Private Sub btnBrowseServer_Click(sender As System.Object, e As System.EventArgs) Handles btnBrowseServer.Click
         Dim port As String = ReadINI(HomeFolder & "\uf90d.ini", "apache", "port", "8284")
         ' Only secure "1" gives https; any other value gives http. The port defaults to 8284.
-        Process.Start(CStr(IIf(ReadINI(HomeFolder & "\uf90d.ini", "apache", "secure", "0") <> "1", "http://", "https://")) & _
+        OpenDocument(CStr(IIf(ReadINI(HomeFolder & "\uf90d.ini", "apache", "secure", "0") <> "1", "http://", "https://")) & _
                                                                       "127.0.0.1" & _
                                                                       ":" & port)
     End Sub
@@ -245,7 +245,7 @@ Public Class FormMain
     End Sub
 
     Private Sub btnManual_Click(sender As System.Object, e As System.EventArgs) Handles btnManual.Click
-        Process.Start(HomeFolder & "\web\en-us\documentation\index.html")
+        OpenDocument(HomeFolder & "\web\en-us\documentation\index.html")
     End Sub
 
     Private Sub btnAcceptLicense_Click(sender As System.Object, e As System.EventArgs) Handles btnAcceptLicense.Click

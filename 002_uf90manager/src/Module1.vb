@@ -13,7 +13,7 @@ Imports System.Web
 
 Module Module1
     Public Function GetShortPathname(ByVal longname As String) As String
-        Dim shortname As StringBuilder = New StringBuilder()
+        Dim shortname As StringBuilder = New StringBuilder(1024)
         shortname.Length = 1024
         APIGetShortPathName(longname, shortname, shortname.Length)
         Return shortname.ToString()

@@ -14,6 +14,7 @@ Module Module2
 
     Public HomeFolder As String, TempFolder As String, RuntimeFolder As String, LocalINI As String, UserDataPath As String
     Public ComSpec As String
+    Public LogFile As String
     Private myexe As String
 
     ''' <summary>
@@ -35,6 +36,19 @@ Module Module2
 
         RuntimeFolder = HomeFolder & "\rt"
         LocalINI = UserDataPath & "\config.ini"
+        LogFile = UserDataPath & "\uf90ss.log"
+    End Sub
+
+    ''' <summary>
+    ''' Opens a web address or document with the desktop's opener. Mono's Process.Start hands
+    ''' neither to xdg-open, so xdg-open is run directly when it fails.
+    ''' </summary>
+    Public Sub OpenDocument(ByVal target As String)
+        Try
+            Process.Start(target)
+        Catch ex As System.ComponentModel.Win32Exception
+            Process.Start("xdg-open", QUOTE & target & QUOTE)
+        End Try
     End Sub
 
     Public Function BaseName(ByVal path As String) As String

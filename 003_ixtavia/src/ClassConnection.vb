@@ -321,8 +321,8 @@ Public Class ClassConnection
     ' Create a 6 char string from the low 6 byte integer
     Private Function bin6(ByVal n As UInt64) As Byte()
         Dim b(5) As Byte : b(0) = Int(n / 1099511627776.0) : Dim l As UInt64 = n Mod 1099511627776.0
-        b(1) = Int(n / 4294967296.0) : l = l Mod 4294967296.0
-        b(2) = Int(n / 16777216.0) : l = l Mod 16777216.0
+        b(1) = Int(l / 4294967296.0) : l = l Mod 4294967296.0
+        b(2) = Int(l / 16777216.0) : l = l Mod 16777216.0
         b(3) = Int(l / 65536.0) : l = l Mod 65536.0
         b(4) = Int(l / 256) : l = l Mod 256
         b(5) = l

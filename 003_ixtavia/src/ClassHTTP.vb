@@ -325,13 +325,13 @@ Public Class ClassHTTP
                 n += 1
                 Dim pdfpath As String = TempFolder & "temp" & System.Diagnostics.Process.GetCurrentProcess.Id & "." & n & ".pdf"
                 PutFile(pdfpath, RetVal)
-                System.Diagnostics.Process.Start(pdfpath)
+                OpenDocument(pdfpath)
 
             Case "text/html", "text/plain"
 
                 If (LCase(RetVal)).StartsWith("http://") _
                 Or (LCase(RetVal)).StartsWith("https://") Then
-                    System.Diagnostics.Process.Start(RetVal)
+                    OpenDocument(RetVal)
                     Return True
                 End If
 
@@ -340,7 +340,7 @@ Public Class ClassHTTP
                     RetVal = Mid(RetVal, RetVal.IndexOf("?") + 1)
                     RetVal = Left(RetVal, RetVal.IndexOf("'"))
                     RetVal = My.Settings.ServerAddress & RetVal
-                    System.Diagnostics.Process.Start(RetVal)
+                    OpenDocument(RetVal)
                     Return True
                 End If
 

@@ -16,9 +16,11 @@ Public Class ClassJob
     End Class
     Enum UserButtonTypes
         ClipboardMonitor
-        Text
-        Button
+        DragDropTarget
+        ActionButton
         TitleBar
+        Text = DragDropTarget
+        Button = ActionButton
     End Enum
     Public Class UserButton
         Public Property Caption As String

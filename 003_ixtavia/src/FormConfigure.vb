@@ -59,7 +59,7 @@ Public Class FormConfigure
  Private Sub LinkLabelBrowser_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabelBrowser.LinkClicked
   ' This opens the saved address, not the text box, so unsaved edits are not used until Save is
   ' pressed.
-  Process.Start(My.Settings.ServerAddress) : End Sub
+  OpenDocument(My.Settings.ServerAddress) : End Sub
 
  Private Sub LinkLabelShowWindows_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabelShowWindows.LinkClicked
   FormActiveWindows.Show() : End Sub

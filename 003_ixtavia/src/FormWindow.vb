@@ -46,6 +46,7 @@ Public Class FormWindow
     Private winTitle As String = ""
     Private MonitorClipboard, MonitorTitle As Boolean
     Private WithEvents cb As Clipboard
+    Private Declare Function GetClipboardSequenceNumber Lib "user32.dll" () As UInteger
 
     Private Sub FormWindow_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
@@ -351,7 +352,7 @@ Public Class FormWindow
 
                 Select Case b.ButtonType
                     Case ClassJob.UserButtonTypes.ClipboardMonitor
-                        ' Clipboard fields react only to clipboard text. Drag-and-drop fields
+                        ' Clipboard fields react only to clipboard text. Drag-and-drop and title fields
                         ' below react only to title text.
                         If source <> ClassJob.UserButtonTypes.ClipboardMonitor Then Continue For
                         If b.Match > "" Then
@@ -376,7 +377,7 @@ Public Class FormWindow
                             c.Controls(0).Text = cbt
 
                         End If
-                    Case ClassJob.UserButtonTypes.DragDropTarget
+                    Case ClassJob.UserButtonTypes.DragDropTarget, ClassJob.UserButtonTypes.TitleBar
                         If source <> ClassJob.UserButtonTypes.TitleBar Then Continue For
                         If b.Match > "" Then
                             Dim r As New System.Text.RegularExpressions.Regex(b.Match)
@@ -649,7 +650,7 @@ Public Class FormWindow
     End Sub
 
     Private Sub ToolStripButtonArchiveBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonArchiveBrowse.Click
-        System.Diagnostics.Process.Start(My.Settings.ServerAddress)
+        OpenDocument(My.Settings.ServerAddress)
     End Sub
 
     Private Sub ToolStripButtonHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButtonHelp.Click
@@ -804,7 +805,7 @@ Public Class FormWindow
         Dim isactive As Boolean = (SystemWindow.ForegroundWindow.HWnd = HW)
         Dim wasactive As Boolean = isactive
 
-        Do Until Not bw.CancellationPending
+        Do Until bw.CancellationPending
             isactive = (SystemWindow.ForegroundWindow.HWnd = HW)
             If isactive <> wasactive Then ' a change
                 wasactive = isactive
@@ -845,7 +846,7 @@ Public Class FormWindow
         Dim curseq As UInteger = 0
         ' Only the sequence number is polled here. The clipboard text is read in ProgressChanged
         ' on the UI thread, because the Clipboard class requires an STA thread.
-        Do Until Not bw.CancellationPending
+        Do Until bw.CancellationPending
             System.Threading.Thread.Sleep(50)
             curseq = GetClipboardSequenceNumber()
             If curseq = cbSeq Then
@@ -898,7 +899,7 @@ Public Class FormWindow
     Private Sub BackgroundTitle_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundTitle.DoWork
 
         Dim bw As BackgroundWorker = CType(sender, BackgroundWorker)
-        Do Until Not bw.CancellationPending
+        Do Until bw.CancellationPending
             Threading.Thread.Sleep(50)
             If ApiWindow Is Nothing Then ApiWindow = New SystemWindow(New IntPtr(MonitorHwnd))
             ' ApiWindow and winTitle are shared with the UI thread, which also sets them in

@@ -57,6 +57,8 @@ Module Module1
 
     Public Sub Main()
         If Command().Contains("-configure") Then
+            SettingsKeyRoot = DirName(Application.UserAppDataRegistry.Name)
+            ReadSettings()
             FormConfigure.ShowDialog()
             System.Windows.Forms.Application.Exit()
         End If
@@ -128,7 +130,7 @@ Module Module1
             ' ends the program before any connection is tried.
             Do While My.Settings.ServerAddress = ""
 
-                If FormConfigure.ShowDialog() = Windows.Forms.DialogResult.Cancel Then
+                If FormConfigure.ShowDialog() = System.Windows.Forms.DialogResult.Cancel Then
                     Application.Exit()
                     Exit Sub
                 End If
@@ -659,6 +661,18 @@ Module Module1
         Dim s As String = GetMsg("Main", "msgNotLicensed")
 
         Module1.MyFormMonitor.ShowNotification(s, "")
+    End Sub
+
+    ''' <summary>
+    ''' Opens a document or web address with the desktop's opener. Mono's Process.Start of a
+    ''' document or address fails on Linux without running xdg-open, so that is then run itself.
+    ''' </summary>
+    Public Sub OpenDocument(ByVal target As String)
+        Try
+            Process.Start(target)
+        Catch ex As System.ComponentModel.Win32Exception
+            Process.Start("xdg-open", """" & target & """")
+        End Try
     End Sub
 
 End Module

@@ -1,3 +1,4 @@
+Namespace OpConBase
 ''' <summary>
 ''' Members take implicit values 0 to 3; reordering changes them.
 ''' </summary>
@@ -7,3 +8,4 @@ Public Enum enumConnectionType
     Design
     ImageManager
 End Enum
+End Namespace

@@ -1,0 +1,99 @@
+Imports System.Diagnostics, System.IO, System.Net, System.Net.Sockets, System.Text
+Imports ixtavia, ixtavia.OpConBase
+Imports Xunit
+
+' Starts the docserver stand-in (stubs/docserver) on a free port with a folder of its own.
+Public Class StandIn
+    Implements IDisposable
+    Public Port As Integer, Folder As String = Path.Combine(Path.GetTempPath(), "docserver" & Guid.NewGuid().ToString("N"))
+    Public P As Process
+
+    Public Sub New()
+        Dim l As New TcpListener(IPAddress.Loopback, 0) : l.Start()
+        Port = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
+        P = Process.Start(New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "docserver.exe"), Port & " " & Folder) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        P.StandardOutput.ReadLine()
+    End Sub
+
+    Public Function Open(Optional t As enumConnectionType = enumConnectionType.Info) As ClassConnection
+        Dim c As New ClassConnection
+        Assert.True(c.Connect("127.0.0.1", Port, t, 10), c.lastErrorMessage)
+        Return c
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        P.Kill() : P.WaitForExit()
+        Directory.Delete(Folder, True)
+    End Sub
+End Class
+
+Public Class ConnectionTests
+    Implements IClassFixture(Of StandIn)
+    ReadOnly S As StandIn
+    Shared ReadOnly Enc As Encoding = Encoding.GetEncoding(1252)
+
+    Public Sub New(s As StandIn)
+        Me.S = s
+    End Sub
+
+    ' Every byte value, so the 1252 text round trip is checked too.
+    Shared Function Data(n As Integer) As String
+        Dim b(n - 1) As Byte
+        For i = 0 To n - 1 : b(i) = CByte((i * 7) Mod 256) : Next
+        Return Enc.GetString(b)
+    End Function
+
+    Shared Function B4(n As Integer) As String
+        Return Enc.GetString({CByte(n >> 24 And 255), CByte(n >> 16 And 255), CByte(n >> 8 And 255), CByte(n And 255)})
+    End Function
+
+    <Fact>
+    Sub Commands_AsTheExampleCallsThem()
+        Dim c = S.Open(), v = "", list() As String = Nothing
+        Assert.Equal(S.P.Id, c.ServerPID)
+        Assert.True(c.GetVersion(v)) : Assert.Equal("docserver stand-in 1.0", v)
+        Assert.True(c.SetGbl("g1", "value one")) : Assert.True(c.GetGbl("g1", v)) : Assert.Equal("value one", v)
+        Assert.True(c.PutFile("a.txt", "hello"))
+        Assert.True(c.GetDirectory("", list)) : Assert.Contains("a.txt", list)
+        Assert.True(c.RenameFile("a.txt", "b.txt"))
+        Assert.True(c.GetFile("b.txt", v)) : Assert.Equal("hello", v)
+        Assert.True(c.EraseFile("b.txt")) : Assert.False(File.Exists(Path.Combine(S.Folder, "b.txt")))
+        c.Disconnect() : Assert.False(c.IsConnected)
+    End Sub
+
+    <Fact>
+    Sub Framing_FiveDigitsAndPast99999()
+        Dim c = S.Open(), r = "", d = Data(120000)
+        ' A 120000-byte command goes out as "b" 00 01 D4 C0, and its read back comes the same way.
+        Assert.True(c.docmd("xw" & B4(0) & B4(d.Length) & Chr(5) & "f.bin" & d, r))
+        Assert.Equal(120000L, New FileInfo(Path.Combine(S.Folder, "f.bin")).Length)
+        Assert.True(c.docmd("xr" & B4(0) & B4(200000) & Chr(5) & "f.bin", r))
+        Assert.Equal(d, r)
+        Assert.True(c.docmd("xr" & B4(119990) & B4(200000) & Chr(5) & "f.bin", r))
+        Assert.Equal(d.Substring(119990), r)
+    End Sub
+
+    <Fact>
+    Sub GetFile_ReadsIn30000BytePiecesUntilError2()
+        Dim c = S.Open(), r = "", d = Data(90000)
+        Assert.True(c.PutFile("c.bin", d))
+        Assert.True(c.GetFile("c.bin", r)) : Assert.Equal(d, r)
+        Assert.True(c.PutFile("c.bin", d.Substring(0, 30001)))
+        Assert.True(c.GetFile("c.bin", r)) : Assert.Equal(d.Substring(0, 30001), r)
+    End Sub
+
+    <Fact>
+    Sub ErrorReplies()
+        Dim c As New ClassConnection, r = "x"
+        Assert.False(c.Connect("127.0.0.1", S.Port, enumConnectionType.ImageManager, 10))
+        Assert.Equal(4, c.lastError) : Assert.Equal("Error 4", c.lastErrorMessage)
+        c = S.Open()
+        Assert.False(c.docmd("zz", r)) : Assert.Equal(1, c.lastError)
+        Assert.False(c.GetFile("none.bin", r)) : Assert.Equal(3, c.lastError) : Assert.Equal("", r)
+        Assert.False(c.RenameFile("none.bin", "n.bin")) : Assert.Equal(3, c.lastError)
+        Assert.True(c.GetVersion(r))
+        Dim l As New TcpListener(IPAddress.Loopback, 0) : l.Start()
+        Dim free = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
+        Assert.False(New ClassConnection().Connect("127.0.0.1", free, enumConnectionType.Info, 10))
+    End Sub
+End Class
