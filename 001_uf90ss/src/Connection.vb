@@ -7,7 +7,7 @@ Imports Ionic.Zlib
 
 
 Public Class Connection
-    Private txtbox As System.Windows.Forms.TextBox = FormMain.txtLog
+    Private txtbox As System.Windows.Forms.TextBox
     Private DBConnections As New Dictionary(Of String, ADODB.Connection)
 
     Public WithEvents Sock As Socket

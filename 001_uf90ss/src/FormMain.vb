@@ -218,10 +218,10 @@ Public Class FormMain
         Call Me.ForceAvailableRow()
     End Sub
     Private Sub lblGhostscript_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblGhostscript.LinkClicked
-        Process.Start("http://ghostscript.com")
+        OpenDocument("http://ghostscript.com")
     End Sub
     Private Sub lblMagick_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblMagick.LinkClicked
-        Process.Start("http://imagemagick.net")
+        OpenDocument("http://imagemagick.net")
     End Sub
     ''' <summary>
     ''' Start/Stop and Install/Uninstall are each kept mutually exclusive, and a child of the server

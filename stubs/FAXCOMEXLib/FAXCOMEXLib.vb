@@ -114,10 +114,10 @@ Namespace FAXCOMEXLib
 
         ' Only this machine's fax service can be reached: another or unknown name is refused.
         Public Sub Connect(ByVal bstrServerName As String)
-            Dim Local As New List(Of IPAddress)(Dns.GetHostAddresses(Dns.GetHostName()))
             Try
+                If String.Compare(bstrServerName, Environment.MachineName, True) = 0 Then ServerName = bstrServerName : Exit Sub
                 For Each A As IPAddress In Dns.GetHostAddresses(bstrServerName)
-                    If IPAddress.IsLoopback(A) OrElse Local.Contains(A) Then ServerName = bstrServerName : Exit Sub
+                    If IPAddress.IsLoopback(A) OrElse Array.IndexOf(Dns.GetHostAddresses(Dns.GetHostName()), A) >= 0 Then ServerName = bstrServerName : Exit Sub
                 Next
             Catch ex As Exception
             End Try

@@ -8,11 +8,11 @@ R=$(cd "$(dirname "$0")/../.." && pwd)
 D=$(mkdir -p "$1" && cd "$1" && pwd)
 B=bin/Debug/net48
 mkdir -p "$D/rt/proc" "$D/prog" "$D/supserver" "$D/web/en-us/documentation"
-cp "$R"/002_uf90manager/src/$B/*.{exe,dll,config} "$R/stubs/kernel32/libkernel32.so" "$D/"
-cp "$R/stubs/uf90drun/$B/uf90drun.exe" "$R/stubs/pxpreg/$B/pxpreg.exe" "$D/rt/"
-cp "$R/stubs/uf90c/$B/uf90c.exe" "$D/"
-cp "$R/stubs/uf90drun/bin/proc/uf90drun.exe" "$D/rt/proc/"
-for f in "$R"/001_uf90ss/src/$B/*.{exe,dll,config}; do [ -f "$f" ] && cp "$f" "$D/supserver/" || :; done
+cp --remove-destination "$R"/002_uf90manager/src/$B/*.{exe,dll,config} "$R/stubs/kernel32/libkernel32.so" "$D/"
+cp --remove-destination "$R/stubs/uf90drun/$B/uf90drun.exe" "$R/stubs/pxpreg/$B/pxpreg.exe" "$D/rt/"
+cp --remove-destination "$R/stubs/uf90c/$B/uf90c.exe" "$D/"
+cp --remove-destination "$R/stubs/uf90drun/bin/proc/uf90drun.exe" "$D/rt/proc/"
+for f in "$R"/001_uf90ss/src/$B/*.{exe,dll,config}; do [ -f "$f" ] && cp --remove-destination "$f" "$D/supserver/" || :; done
 printf '[runtime]\r\nhome=%s\r\n' "$D" > "$D/rt/runtime.ini"
 for p in uflist ufaa cpaa; do echo "stand-in program file, run by rt/uf90drun.exe" > "$D/prog/$p.pv"; done
 for f in deliver.ini forms.ini email.ini subst ufparam.txt prog/mailcall; do printf '; default %s\r\n' "${f##*/}" > "$D/$f.sds"; done
@@ -27,6 +27,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/$LICPORT) 2>/dev/null; then
 fi
 export MONO_IOMAP=all ComSpec="$R/stubs/cmd/$B/cmd.exe" appdata="${appdata:-$D/appdata}"
 export COMSPEC="$ComSpec"  # the code reads it under both names; Linux names are case-sensitive
+export MONO_PATH="$D/supserver${MONO_PATH:+:$MONO_PATH}"  # supserver\uf90ss.exe, run by a "\" path, finds its dlls
 export http_proxy=http://127.0.0.1:$LICPORT XDG_OPEN_LOG="${XDG_OPEN_LOG:-$D/opened.txt}"
 export PATH="$R/stubs/net/$B:$R/stubs/taskkill/$B:$R/stubs/xdg-open:$PATH"
 exec mono "$D/uf90manager.exe" "$@"

@@ -53,7 +53,7 @@ Public Class SsServer
     ''' <summary>Sends each transaction as one frame (job number = its place) and returns the replies.</summary>
     Public Function Ask(ParamArray Trans As String()) As String()
         Dim Replies As New List(Of String)
-        Using C As New TcpClient("127.0.0.1", Port), S As NetworkStream = C.GetStream
+        Using C As New TcpClient("127.0.0.1", Port) With {.ReceiveTimeout = 60000}, S As NetworkStream = C.GetStream
             For i As Integer = 0 To Trans.Length - 1
                 Dim T As Byte() = Latin1.GetBytes(Be4(Trans(i).Length + 4) & Be4(i + 1) & Trans(i))
                 S.Write(T, 0, T.Length)
@@ -131,5 +131,29 @@ Public Class DbTests
         Assert.Equal("Error: 1 The data source is not connected", R(0))
         Assert.StartsWith("Error: 3 ", R(2))
         Assert.Contains("no such column", R(2))
+    End Sub
+End Class
+
+''' <summary>The "..." button of a data source row, in this process (with the window tests, one form at a time).</summary>
+<Collection("uf90ss jobs")>
+Public Class DataLinkTests
+    <Fact>
+    Public Sub DataLinkButtonFillsRowOrLeavesItOnCancel()
+        Using F As New FormMain
+            F.DataSources.Rows.Add("main", "old")
+            For Each Ok As Boolean In {False, True}
+                Dim T As New Windows.Forms.Timer With {.Interval = 200}
+                AddHandler T.Tick, Sub()
+                                       Dim D = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).FirstOrDefault(Function(W) W.Text = "Data Link Properties")
+                                       If D Is Nothing Then Exit Sub
+                                       T.Stop()
+                                       D.Controls("txtConnectionString").Text = "Driver=SQLite3;Database=/x.db"
+                                       D.DialogResult = If(Ok, Windows.Forms.DialogResult.OK, Windows.Forms.DialogResult.Cancel)
+                                   End Sub
+                T.Start()
+                GetType(FormMain).GetMethod("DataSources_CellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, {Nothing, New Windows.Forms.DataGridViewCellEventArgs(2, 0)})
+                Assert.Equal(If(Ok, "Driver=SQLite3;Database=/x.db", "old"), F.DataSources.Rows(0).Cells(1).Value)
+            Next
+        End Using
     End Sub
 End Class
