@@ -7,6 +7,8 @@ for mk in stubs/*/Makefile; do [ -f "$mk" ] && make -s -C "$(dirname "$mk")"; do
 for p in stubs/*/*.vbproj */src/*.vbproj examples/*/*.vbproj; do
   [ -f "$p" ] && dotnet build -nologo -v q "$p"
 done
+rc=0
 for t in tests/*/*.vbproj; do
-  dotnet test -nologo "$t"
+  dotnet test -nologo "$t" || rc=1
 done
+exit $rc

@@ -76,7 +76,7 @@ Module IxServer
                     reply = "http://127.0.0.1:" & Port & "/?fl=" & Web.HttpUtility.UrlEncode(f("selected"))
                 Case "href"
                     type = "text/html"
-                    reply = "<html><script>location.href='/ufcgi?fl=" & Web.HttpUtility.UrlEncode(f("selected")) & "&t=" & Now.Ticks & "'</script></html>"
+                    reply = "<html><script>location.href='/ufcgi?fl=" & Web.HttpUtility.UrlEncode(f("selected")) & "'</script></html>"
                 Case "message", "error"
                     reply = m.Groups(1).Value & ": " & fields.Replace(vbLf, "\n")
                 Case "html"

@@ -13,11 +13,16 @@ Public Class JobTests
     Private Function Started(Optional ByVal home As String = Nothing) As String
         If home Is Nothing Then home = D.NewHome()
         D.StartIx(home)
-        Desk.WaitFor(Function() Desk.Log(home).Contains("Loaded rule file"))
+        Desk.WaitFor(Function() Desk.Log(home).Contains("Loaded rule file") AndAlso Desk.Log(home).Contains("other: "))
         Return home
     End Function
 
     ' A button of the job window, after the pointer brings the window up full size.
+    ' A toolbar button of the job window w, x pixels from its left.
+    Private Sub Tool(ByVal w As String, ByVal x As Integer)
+        Desk.Xdo("mousemove --window " & w & " " & x & " 13 sleep 0.5 click 1")
+    End Sub
+
     Private Sub Press(ByVal name As String)
         D.Over("^Invoice lookup$", 300, 10)
         D.Click(name)
@@ -33,8 +38,11 @@ Public Class JobTests
         Desk.Xdo("key Tab sleep 0.3 type --delay 20 secret")
         Desk.Xdo("mousemove --window " & w & " 578 15 click 1")
         Desk.WaitFor(Function() Desk.Log(h).Contains("Connected to " & D.Url))
-        Dim reg As String = File.ReadAllText(Path.Combine(h, ".mono/registry/CurrentUser/software/ixtavia/ixtavia/defaults/values.xml"))
-        Assert.Contains(D.Url, reg)
+        Dim reg As String = ""
+        Desk.WaitFor(Function()
+                         reg = File.ReadAllText(Path.Combine(h, ".mono/registry/CurrentUser/software/ixtavia/ixtavia/defaults/values.xml"))
+                         Return reg.Contains(D.Url)
+                     End Function)
         Assert.Matches("name=""password""\s+type=""string"">[A-Za-z0-9+/=]{20,}<", reg)
         D.StopIx()
         Dim p As Process = D.StartIx(D.NewHome("login", ""))
@@ -122,12 +130,12 @@ Public Class JobTests
         D.Over("^ixjob-a$")
         Dim w As String = D.Window("^Invoice lookup$")
         D.Over("^Invoice lookup$", 300, 10)
-        Desk.Xdo("mousemove --window " & w & " 103 13 sleep 0.5 click 1")
-        D.Over("^plain-b$")
-        Assert.Matches("Height: [1-9][0-9][0-9]", Desk.Xdo("getwindowgeometry " & w))
-        Desk.Xdo("mousemove --window " & w & " 57 13 click 1")
+        Tool(w, 103)
+        Desk.Xdo("mousemove 600 900 sleep 1")
+        Assert.Matches("Geometry: [0-9]+x[1-9][0-9][0-9]", Desk.Xdo("getwindowgeometry " & w))
+        Tool(w, 57)
         Desk.WaitFor(Function() File.ReadAllText(D.Opened).Contains(D.Url & vbLf))
-        Desk.Xdo("mousemove --window " & w & " 80 13 click 1")
+        Tool(w, 80)
         D.Window("^Help: Invoice lookup$")
         D.CloseWindow("^Invoice lookup$")
         D.Click("^Yes$")
@@ -142,7 +150,9 @@ Public Class JobTests
         D.Window("^Loaded rule file ix.rules$")
         D.StopIx()
         Desk.WaitFor(Function() Not D.Shown("^Loaded rule file ix.rules$"))
-        Dim h As String = Started(D.NewHome("serveraddress", D.Url, "login", "alice", "password", "secret", "shownotifications", "False", "logdetail", "False"))
+        Dim h As String = D.NewHome("serveraddress", D.Url, "login", "alice", "password", "secret", "shownotifications", "False", "logdetail", "False")
+        D.StartIx(h)
+        Desk.WaitFor(Function() Desk.Log(h).Contains("Loaded rule file"))
         Threading.Thread.Sleep(1500)
         Assert.False(D.Shown("^Loaded rule file ix.rules$"))
         Assert.DoesNotContain("invoice: ", Desk.Log(h))

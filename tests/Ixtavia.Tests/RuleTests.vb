@@ -14,7 +14,7 @@ Public Class RuleTests
         With ixtavia.My.MySettings.Default
             .ServerAddress = D.Url : .Login = "alice" : .Password = "secret" : .RuleFile = "" : .LogDetail = False
         End With
-        Module1.TempFolder = Path.GetTempPath()
+        Module1.TempFolder = D.Root & "/"
         Module1.ServerVersion = "9.0"
         Http = New ClassHTTP
     End Sub
@@ -74,7 +74,7 @@ Public Class RuleTests
         File.WriteAllText(Path.Combine(D.Srv, "server.ini"), "arc=1")
         ixtavia.My.MySettings.Default.ServerAddress = "http://127.0.0.1:1/ufcgi"
         Http.TestConnection()
-        Assert.Equal("connected badlogin notlicensed error ", Left(seen, 38))
+        Assert.StartsWith("connected badlogin notlicensed error ", seen)
     End Sub
 
     <Fact>
@@ -89,9 +89,9 @@ Public Class RuleTests
         Assert.False(Http.GetRuleFile(s))
         Assert.Equal("missing.rules", bad)
         ixtavia.My.MySettings.Default.RuleFile = ""
-        Module1.ServerVersion = "8.0"
+        ixtavia.My.MySettings.Default.ServerAddress = "http://127.0.0.1:1/ufcgi"
         Assert.False(Http.GetRuleFile(s))
-        Assert.Equal("<no uf80.ini>", bad)
+        Assert.Equal("<no uf90.ini>", bad)
     End Sub
 
     <Fact>
