@@ -3,16 +3,16 @@
 # here. "home.sh DIR" lays DIR out around a copy of the built uf90manager.exe (from the stand-ins
 # in stubs/, after build.sh); "home.sh DIR run [switches]" also starts the licensing-server
 # stand-in if it is not up and starts the manager there with the environment it needs.
-set -e
+set -e  # files are copied only when newer: a running twin keeps its file
 R=$(cd "$(dirname "$0")/../.." && pwd)
 D=$(mkdir -p "$1" && cd "$1" && pwd)
 B=bin/Debug/net48
 mkdir -p "$D/rt/proc" "$D/prog" "$D/supserver" "$D/web/en-us/documentation"
-cp --remove-destination "$R"/002_uf90manager/src/$B/*.{exe,dll,config} "$R/stubs/kernel32/libkernel32.so" "$D/"
-cp --remove-destination "$R/stubs/uf90drun/$B/uf90drun.exe" "$R/stubs/pxpreg/$B/pxpreg.exe" "$D/rt/"
-cp --remove-destination "$R/stubs/uf90c/$B/uf90c.exe" "$D/"
-cp --remove-destination "$R/stubs/uf90drun/bin/proc/uf90drun.exe" "$D/rt/proc/"
-for f in "$R"/001_uf90ss/src/$B/*.{exe,dll,config}; do [ -f "$f" ] && cp --remove-destination "$f" "$D/supserver/" || :; done
+cp -pu --remove-destination "$R"/002_uf90manager/src/$B/*.{exe,dll,config} "$R/stubs/kernel32/libkernel32.so" "$D/"
+cp -pu --remove-destination "$R/stubs/uf90drun/$B/uf90drun.exe" "$R/stubs/pxpreg/$B/pxpreg.exe" "$D/rt/"
+cp -pu --remove-destination "$R/stubs/uf90c/$B/uf90c.exe" "$D/"
+cp -pu --remove-destination "$R/stubs/uf90drun/bin/proc/uf90drun.exe" "$D/rt/proc/"
+for f in "$R"/001_uf90ss/src/$B/*.{exe,dll,config}; do [ -f "$f" ] && cp -pu --remove-destination "$f" "$D/supserver/" || :; done
 printf '[runtime]\r\nhome=%s\r\n' "$D" > "$D/rt/runtime.ini"
 for p in uflist ufaa cpaa; do echo "stand-in program file, run by rt/uf90drun.exe" > "$D/prog/$p.pv"; done
 for f in deliver.ini forms.ini email.ini subst ufparam.txt prog/mailcall; do printf '; default %s\r\n' "${f##*/}" > "$D/$f.sds"; done

@@ -65,9 +65,9 @@ Public Class JobTests
         S.Manager(h, "-restart")
         Assert.True(S.WaitFor(Function() IsServerRunning() AndAlso Process.GetProcessesByName("uf90drun")(0).Id <> first))
         S.Manager(h, "-stop")
-        Assert.False(IsServerRunning())
+        Assert.True(S.WaitFor(Function() Not IsServerRunning()))
         S.Manager(h, "-start")
-        Dim web As Process = Process.Start("sleep", "300")
+        Dim web As Process = Process.Start("bash", "-c 'sleep 300; : " & h & "'")
         File.WriteAllText(h & "/apache.pid", web.Id & vbCrLf)
         Assert.True(S.WaitFor(AddressOf IsServerRunning))
         S.Manager(h, "-stopall")
@@ -84,7 +84,7 @@ Public Class JobTests
         Assert.Equal(Process.GetProcessesByName("uf90drun")(0).Id.ToString, row(0))
         Assert.True(IsDate(row(1)))
         S.Manager(h, "-stop")
-        Assert.Equal("", GetProcesses())
+        Assert.True(S.WaitFor(Function() GetProcesses() = ""))
     End Sub
 
     <Fact>
@@ -96,7 +96,6 @@ Public Class JobTests
             Dim g As Gui = S.Gui(h)
             g.Click(106, 16)
             Assert.True(g.Dialog("Server Manager", 1))
-            g.P.Kill()
             S.Manager(h, "-install -login U -password P")
             Assert.True(IsService())
             Assert.Equal("U", Registry.GetValue(SVC, "ObjectName", ""))
@@ -105,12 +104,12 @@ Public Class JobTests
             g.Click(132, 16)
             Assert.True(g.Dialog("Please confirm"))
             Assert.True(S.WaitFor(Function() S.Run("bash", "-c '" & net & "'").Contains("invalid")))
-            Assert.False(IsServerRunning())
+            Assert.True(S.WaitFor(Function() Not IsServerRunning()))
             S.Manager(h, "-install")
             Assert.True(S.WaitFor(AddressOf IsServerRunning))
             S.Manager(h, "-uninstall")
             Assert.Contains("invalid", S.Run("bash", "-c '" & net & "'"))
-            Assert.False(IsServerRunning())
+            Assert.True(S.WaitFor(Function() Not IsServerRunning()))
         Finally
             S.Run("mono", h & "/rt/uf90drun.exe -u UnForm_9.0")
         End Try

@@ -49,6 +49,7 @@ Public Class RuleTests
     <Fact>
     Public Sub SystemIdAndExpiryFromTheLicenceTool()
         Dim h As String = S.NewHome()
+        File.Copy(S.Root & "/stubs/kernel32/libkernel32.so", Path.GetDirectoryName(GetType(FormMain).Assembly.Location) & "/libkernel32.so", True)
         ComSpec = S.Root & "/stubs/cmd/bin/Debug/net48/cmd.exe"
         TempFolder = Path.GetTempPath()
         RuntimeFolder = h & "\rt"

@@ -13,6 +13,7 @@ Public Class Stage
     Private ReadOnly Port As Integer
     Private ReadOnly Lic As Process
     Private ReadOnly Homes As New List(Of String)
+    Private Last As Process
 
     Public Sub New()
         Root = AppDomain.CurrentDomain.BaseDirectory
@@ -37,14 +38,15 @@ Public Class Stage
 
     ' The manager with switches, started as the README says.
     Public Sub Manager(home As String, switches As String)
-        Run("bash", Root & "/stubs/home/home.sh " & home & " run " & switches)
+        Run("bash", Root & "/stubs/home/home.sh " & home & " run " & switches, False)
     End Sub
 
-    Public Function Run(file As String, args As String) As String
-        Dim psi As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+    ' Output is read only when asked: a server it starts would hold the pipe open.
+    Public Function Run(file As String, args As String, Optional read As Boolean = True) As String
+        Dim psi As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = read}
         psi.EnvironmentVariables("LICPORT") = Port.ToString
         Using p As Process = Process.Start(psi)
-            Dim o As String = p.StandardOutput.ReadToEnd()
+            Dim o As String = If(read, p.StandardOutput.ReadToEnd(), "")
             p.WaitForExit()
             Return o
         End Using
@@ -69,10 +71,13 @@ Public Class Stage
 
     ' The manager's window; Click is relative to its top left corner.
     Public Function Gui(home As String) As Gui
+        If Last IsNot Nothing AndAlso Not Last.HasExited Then Last.Kill()
+        Assert.True(WaitFor(Function() Windows("Server Manager") = 0))
         Dim g As New Gui With {.S = Me}
         Dim psi As New ProcessStartInfo("bash", Root & "/stubs/home/home.sh " & home & " run") With {.UseShellExecute = False}
         psi.EnvironmentVariables("LICPORT") = Port.ToString
         g.P = Process.Start(psi)
+        Last = g.P
         Assert.True(WaitFor(Function() Windows("Server Manager") = 1))
         Dim geo As String = Run("xdotool", "search --name ""^Server Manager$"" getwindowgeometry --shell")
         g.X = CInt(Text.RegularExpressions.Regex.Match(geo, "X=(\d+)").Groups(1).Value)
