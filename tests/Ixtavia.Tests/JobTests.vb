@@ -104,6 +104,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub X5_TextDroppedOnField_SentWithJob()
+        Started()
+        D.Over("^ixjob-a$")
+        D.Over("^Invoice lookup$", 300, 10)
+        Assert.True(D.Drop("^Invoice lookup$", "^Dropped$", "drop 42 Ü"))
+        Dim mark As Integer = D.Requests().Length
+        Press("^PDF$")
+        Desk.WaitFor(Function() D.Requests().Substring(mark).Contains("button=PDF"))
+        Assert.Contains("Window=ixjob-a" & vbLf & "Dropped=drop 42 Ü" & vbLf, D.Requests().Substring(mark).Replace(vbCr, ""))
+        D.StopIx()
+    End Sub
+
+    <Fact>
     Public Sub X6_RunJob_PdfMessageErrorUnknown()
         Dim h As String = Started()
         D.Over("^ixjob-a$")
