@@ -24,13 +24,13 @@ Public Class FaxTests
         Dim Ps As String = Path.Combine(Srv.Dir, "p.ps"), Out As String = Path.Combine(Srv.Dir, "p.pdf")
         File.WriteAllText(Ps, "%!PS" & vbLf & "/Helvetica findfont 20 scalefont setfont 72 700 moveto (Page one) show showpage" & vbLf)
         Process.Start("gs", "-q -dBATCH -dNOPAUSE -sDEVICE=pdfwrite -sOutputFile=" & Out & " " & Ps).WaitForExit()
-        Return SsServer.Latin1.GetString(File.ReadAllBytes(Out))
+        Return Ss.L1.GetString(File.ReadAllBytes(Out))
     End Function
 
     <Fact>
     Public Sub FaxQueuesPdfAsTiff()
         Dim Outbox As String = Path.Combine(Srv.Dir, "outbox")
-        Dim R = Srv.Ask(Fax("Ann=5551234;Bob=5555678,5550001", "subject=Report,note=One\nTwo,time=2027-01-02 10:30,receipt=a@b.org," &
+        Dim R = Srv.AskAll(Fax("Ann=5551234;Bob=5555678,5550001", "subject=Report,note=One\nTwo,time=2027-01-02 10:30,receipt=a@b.org," &
             "cover=std.cov,fromname=Carl,city=Town,toname=Ann Smith,attachfax,bogus=1", "report.pdf", Pdf()))
         Assert.Equal({""}, R)
         Dim Sent As String = File.ReadAllText(Directory.GetFiles(Outbox, "*.txt").Single)
@@ -39,7 +39,7 @@ Public Class FaxTests
                 "CoverPage=std.cov", "ScheduleType=fstSPECIFIC_TIME", "ScheduleTime=2027-01-02 10:30:00", "Subject=Report", "Note=One" & vbCrLf & "Two"}
             Assert.Contains(Line, Sent)
         Next
-        Assert.StartsWith("II*", SsServer.Latin1.GetString(File.ReadAllBytes(Directory.GetFiles(Outbox, "*.tif").Single)))
+        Assert.StartsWith("II*", Ss.L1.GetString(File.ReadAllBytes(Directory.GetFiles(Outbox, "*.tif").Single)))
         Threading.Thread.Sleep(300)
         Dim Log As String
         Using S As New FileStream(Path.Combine(Srv.Dir, "UnForm_9.0/uf90ss.log"), FileMode.Open, FileAccess.Read, FileShare.ReadWrite), Rd As New StreamReader(S)
@@ -50,7 +50,7 @@ Public Class FaxTests
 
     <Fact>
     Public Sub FaxErrors()
-        Dim R = Srv.Ask(Fax("5550000", "time=soon", "a.tif", "II*"), Fax("5550000", "", "a.xyz", "text"), Fax("5550000", "", "a.pdf", "not a pdf"))
+        Dim R = Srv.AskAll(Fax("5550000", "time=soon", "a.tif", "II*"), Fax("5550000", "", "a.xyz", "text"), Fax("5550000", "", "a.pdf", "not a pdf"))
         Assert.Equal("Error: 1 Invalid time value", R(0))
         Assert.Equal("Error: 2 No print association for file type xyz", R(1))
         Assert.Equal("Error: 3 The PDF file could not be converted to TIFF for faxing", R(2))

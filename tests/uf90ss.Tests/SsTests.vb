@@ -101,7 +101,7 @@ Public Class Ss
         End Using
     End Function
 
-    Private Shared Function Recv(S As NetworkStream, N As Integer) As Byte()
+    Protected Shared Function Recv(S As NetworkStream, N As Integer) As Byte()
         Dim Buf(N - 1) As Byte, Got As Integer
         While Got < N
             Dim R As Integer = S.Read(Buf, Got, N - Got)
