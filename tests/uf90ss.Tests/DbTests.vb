@@ -3,8 +3,8 @@ Imports System.Net.Sockets
 Imports Xunit
 
 ''' <summary>
-''' "uf90ss -start" with an SQLite ODBC source, a broken one and a fax outbox; also gives tif files
-''' the print association the fax job asks the registry for.
+''' "uf90ss -start" with an SQLite ODBC source, a broken one and a fax outbox; also gives tif and pdf
+''' files the print associations the fax job asks the registry for.
 ''' </summary>
 Public Class SsServer
     Inherits Ss
@@ -12,8 +12,8 @@ Public Class SsServer
     Public Sub New()
         Directory.CreateDirectory(Dir & "/outbox")
         Config("ghostscript=gs", "[DataSources]", "main=Driver=SQLite3;Database=" & Dir & "/t.db", "broken=Driver=NoSuchDriver")
-        Microsoft.Win32.Registry.SetValue("HKEY_CLASSES_ROOT\.tif", "", "tiffile")
-        Microsoft.Win32.Registry.SetValue("HKEY_CLASSES_ROOT\tiffile\shell\printto\command", "", "lp -d ""%2"" ""%1""")
+        ' The print associations, written by faxreg as the README has a user do once.
+        Run(Root & "/stubs/faxreg/bin/Debug/net48/faxreg.exe", "mono").WaitForExit()
         Environment.SetEnvironmentVariable("FAX_OUTBOX", Dir & "/outbox")
         Run("-start")
         Until(AddressOf Listening)
