@@ -1,8 +1,9 @@
 ' Stand-in for net.exe's "net start <service>" and "net stop <service>". A service is the key
 ' HKLM\SYSTEM\CurrentControlSet\Services\<name> (or the key whose DisplayName is <name>); its
 ' ImagePath value is the command line to run (program first, double quotes group, a managed .exe
-' runs through mono). Start runs it detached and keeps its process id in the value Pid; stop ends
-' that process and removes Pid.
+' runs through mono). Start runs it detached and keeps its process id in the value Pid (a service
+' that ends within three seconds could not be started; its error output is net's); stop ends that
+' process and removes Pid.
 Imports Microsoft.Win32
 Module Net
     Const ROOT As String = "SYSTEM\CurrentControlSet\Services"
@@ -30,12 +31,16 @@ Module Net
             If words.Count = 0 Then Console.WriteLine("The service has no ImagePath.") : Return 2
             words(0) = words(0).Replace("\", "/")
             If File.Exists(words(0)) AndAlso File.ReadAllBytes(words(0)).Take(2).SequenceEqual({77, 90}) Then words.Insert(0, "mono")
-            Dim psi As New ProcessStartInfo("/bin/sh", "-c " & Q(String.Join(" ", words.Select(Function(s) "'" & s.Replace("'", "'\''") & "'")) & " </dev/null >/dev/null 2>&1 & echo $!"))
+            Dim psi As New ProcessStartInfo("/bin/sh", "-c " & Q(String.Join(" ", words.Select(Function(s) "'" & s.Replace("'", "'\''") & "'")) & " </dev/null >/dev/null & echo $!"))
             psi.UseShellExecute = False
             psi.RedirectStandardOutput = True
             Dim sh As Process = Process.Start(psi)
             pid = CInt(Val(sh.StandardOutput.ReadToEnd()))
             sh.WaitForExit()
+            For i As Integer = 1 To 30
+                If Not Directory.Exists("/proc/" & pid) Then Console.WriteLine("The " & name & " service could not be started.") : Return 2
+                Threading.Thread.Sleep(100)
+            Next
             svc.SetValue("Pid", pid)
             Console.WriteLine("The " & name & " service was started successfully.")
         ElseIf args(0).ToLower = "stop" Then

@@ -1,8 +1,11 @@
-' Stand-in for uf90drun.exe, the document server's runtime.
-'  uf90drun.exe <ini> <home>\prog\uflist.pv      the server: stays up until uf90d.die appears in
-'                                                the home, then removes it and ends. Meanwhile
-'                                                its native twin proc/uf90drun.exe (twin.c) runs;
-'                                                it ends too when that is killed.
+' Stand-in for uf90drun.exe, the document server's runtime. It holds no licence.
+'  uf90drun.exe <ini> <home>\prog\uflist.pv      the server: refused, as this runtime holds no
+'                                                licence. Only where a test has put the file
+'                                                "licensed" beside this stand-in it serves: stays
+'                                                up until uf90d.die appears in the home, then
+'                                                removes it and ends. Meanwhile its native twin
+'                                                proc/uf90drun.exe (twin.c) runs; it ends too
+'                                                when that is killed.
 '  uf90drun.exe <ini> <home>\prog\ufaa.pv|cpaa.pv -arg <outfile> ...   activation: writes an
 '                                                "error:" line refusing it; it activates nothing.
 '  uf90drun.exe -i <ini> <name> <description> 1 <home> '-bkg <program>' [""] [login] [password]
@@ -33,10 +36,12 @@ Module Uf90drun
         If args.Length < 2 Then Console.Error.WriteLine("usage: uf90drun <ini> <program> [-arg ...]") : Return 1
         Dim prog As String = args(1).Replace("\", "/")
         Dim progArgs() As String = args.SkipWhile(Function(a) a <> "-arg").Skip(1).ToArray()
+        Dim rt As String = Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location.Replace("\", "/"))
         Select Case Path.GetFileName(prog).ToLower
             Case "uflist.pv"
+                If Not File.Exists(rt & "/licensed") Then Console.Error.WriteLine(prog & ": refused: this runtime holds no licence.") : Return 1
                 Dim die As String = Path.Combine(Path.GetDirectoryName(Path.GetDirectoryName(prog)), "uf90d.die")
-                Dim twin As Process = Process.Start(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location.Replace("\", "/")) & "/proc/uf90drun.exe", String.Join(" ", args.Select(Function(a) """" & a.Replace("\", "\\") & """")))
+                Dim twin As Process = Process.Start(rt & "/proc/uf90drun.exe", String.Join(" ", args.Select(Function(a) """" & a.Replace("\", "\\") & """")))
                 Do Until File.Exists(die) OrElse twin.HasExited
                     Threading.Thread.Sleep(500)
                 Loop

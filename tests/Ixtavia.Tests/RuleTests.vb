@@ -69,7 +69,7 @@ Public Class RuleTests
         ixtavia.My.MySettings.Default.Password = "wrong"
         Assert.False(Http.TestConnection())
         ixtavia.My.MySettings.Default.Password = "secret"
-        File.WriteAllText(Path.Combine(D.Srv, "server.ini"), "arc=0")
+        File.Delete(Path.Combine(D.Srv, "server.ini"))
         Assert.False(Http.TestConnection())
         File.WriteAllText(Path.Combine(D.Srv, "server.ini"), "arc=1")
         ixtavia.My.MySettings.Default.ServerAddress = "http://127.0.0.1:1/ufcgi"

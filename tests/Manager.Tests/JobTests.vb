@@ -53,6 +53,11 @@ Public Class JobTests
         g.Click(20, 16)
         Assert.True(g.Dialog("Server Manager", 1))
         Assert.False(IsServerRunning())
+        ' The runtime holds no licence: it refuses to serve.
+        S.Manager(h, "-start")
+        Threading.Thread.Sleep(3000)
+        Assert.False(IsServerRunning())
+        File.WriteAllText(h & "/rt/licensed", "")
         S.Manager(h, "-start")
         Assert.True(S.WaitFor(AddressOf IsServerRunning))
         Threading.Thread.Sleep(1000)
@@ -76,7 +81,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub M5_StatusListsTheServerProcesses()
-        Dim h As String = S.NewHome()
+        Dim h As String = S.NewHome(licensed:=True)
         HomeFolder = h
         S.Manager(h, "-start")
         Assert.True(S.WaitFor(Function() GetProcesses().Contains("uf90drun.exe uflist (")))
@@ -89,7 +94,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub M6_ServiceInstallAndUninstall()
-        Dim h As String = S.NewHome(True)
+        Dim h As String = S.NewHome(True, True)
         Dim net As String = "mono " & S.Root & "/stubs/net/bin/Debug/net48/net.exe stop UnForm_9.0"
         Try
             Assert.False(IsService())
@@ -117,7 +122,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub M7_ToolbarOpensAddressManualAndVersion()
-        Dim h As String = S.NewHome(True)
+        Dim h As String = S.NewHome(True, True)
         File.WriteAllText(h & "/uf90d.ini", "[apache]" & vbCrLf & "port=9443" & vbCrLf & "secure=1" & vbCrLf)
         S.Manager(h, "-start")
         Dim g As Gui = S.Gui(h)

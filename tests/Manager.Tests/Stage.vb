@@ -28,11 +28,13 @@ Public Class Stage
         Threading.Thread.Sleep(1500)
     End Sub
 
-    Public Function NewHome(Optional accepted As Boolean = False) As String
+    ' licensed: the runtime stand-in's state, set only by this call, lets it serve.
+    Public Function NewHome(Optional accepted As Boolean = False, Optional licensed As Boolean = False) As String
         Dim h As String = Path.GetTempPath() & "mgr" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Homes.Add(h)
         Run("bash", Root & "/stubs/home/home.sh " & h)
         If accepted Then File.WriteAllText(h & "/licacc.txt", Now.ToString)
+        If licensed Then File.WriteAllText(h & "/rt/licensed", "")
         Return h
     End Function
 

@@ -278,9 +278,9 @@ Public Class SsProgramTests
         Using S As New Ss
             Try
                 Dim Inst As Process = S.Run("-install")
-                ' The install ends with a message box; Return answers it.
+                ' The install ends with a message box in the middle of the screen; Return answers it there.
                 Ss.Until(Function()
-                             Process.Start("xdotool", "key Return").WaitForExit()
+                             Process.Start("xdotool", "mousemove 640 500 key Return").WaitForExit()
                              Return Inst.WaitForExit(500)
                          End Function, 60)
                 Assert.True(Module1.IsService)
