@@ -61,6 +61,7 @@ Module Module1
             ReadSettings()
             FormConfigure.ShowDialog()
             System.Windows.Forms.Application.Exit()
+            Exit Sub
         End If
 
         MyProcessID = Process.GetCurrentProcess().Id
