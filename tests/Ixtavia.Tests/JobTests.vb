@@ -45,6 +45,12 @@ Public Class JobTests
                      End Function)
         Assert.Matches("name=""password""\s+type=""string"">[A-Za-z0-9+/=]{20,}<", reg)
         D.StopIx()
+        ' -configure ends after its dialog: Save, and no login follows.
+        Dim mark As Integer = D.Requests().Length
+        Dim c As Process = D.Run(Path.Combine(D.Root, "ixtavia"), Path.Combine(D.Repo, "003_ixtavia/src/bin/Debug/net48/ixtavia.exe") & " -configure", h)
+        Desk.Xdo("mousemove --window " & D.Window("^Configuration$") & " 578 15 click 1")
+        Assert.True(c.WaitForExit(15000))
+        Assert.Equal(mark, D.Requests().Length)
         Dim p As Process = D.StartIx(D.NewHome("login", ""))
         Desk.Xdo("mousemove --window " & D.Window("^Configuration$") & " 578 42 click 1")
         Assert.True(p.WaitForExit(15000))
