@@ -41,12 +41,14 @@ Module Module2
 
     ''' <summary>
     ''' Opens a web address or document with the desktop's opener. Mono's Process.Start hands
-    ''' neither to xdg-open, so xdg-open is run directly when it fails.
+    ''' neither to xdg-open, so xdg-open is run directly when it fails, with a file path in this
+    ''' system's form.
     ''' </summary>
     Public Sub OpenDocument(ByVal target As String)
         Try
             Process.Start(target)
         Catch ex As System.ComponentModel.Win32Exception
+            If Not target.Contains("://") Then target = target.Replace("\", Path.DirectorySeparatorChar)
             Process.Start("xdg-open", QUOTE & target & QUOTE)
         End Try
     End Sub

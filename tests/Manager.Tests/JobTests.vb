@@ -19,7 +19,8 @@ Public Class JobTests
             Assert.True(File.Exists(h & "/" & f), f)
         Next
         Assert.Contains("9999", File.ReadAllText(h & "/uf90d.ini"))
-        Assert.Contains("msgNeedLicense=", File.ReadAllText(h & "/appdata/UnForm_9.0/msgs.eng.ini"))
+        ' One messages text for the manager and the support server.
+        Assert.Contains("logstart=", File.ReadAllText(h & "/appdata/UnForm_9.0/msgs.eng.ini"))
     End Sub
 
     <Fact>
@@ -51,7 +52,7 @@ Public Class JobTests
         Dim h As String = S.NewHome(True)
         Dim g As Gui = S.Gui(h)
         g.Click(20, 16)
-        Assert.True(g.Dialog("Server Manager", 1))
+        Assert.True(g.Dialog("Document Server", 1))
         Assert.False(IsServerRunning())
         ' The runtime holds no licence: it refuses to serve.
         S.Manager(h, "-start")
@@ -100,7 +101,7 @@ Public Class JobTests
             Assert.False(IsService())
             Dim g As Gui = S.Gui(h)
             g.Click(106, 16)
-            Assert.True(g.Dialog("Server Manager", 1))
+            Assert.True(g.Dialog("Document Server", 1))
             S.Manager(h, "-install -login U -password P")
             Assert.True(IsService())
             Assert.Equal("U", Registry.GetValue(SVC, "ObjectName", ""))
@@ -129,12 +130,14 @@ Public Class JobTests
         g.Click(170, 16)
         g.Click(198, 16)
         Assert.True(S.WaitFor(Function() File.Exists(h & "/opened.txt") AndAlso File.ReadAllLines(h & "/opened.txt").Length = 2))
-        Assert.Equal({"https://127.0.0.1:9443", h & "\web\en-us\documentation\index.html"}, File.ReadAllLines(h & "/opened.txt"))
+        Assert.Equal({"https://127.0.0.1:9443", h & "/web/en-us/documentation/index.html"}, File.ReadAllLines(h & "/opened.txt"))
         g.Click(260, 16)
         Assert.True(S.WaitFor(Function() S.Windows("uf90c") = 1))
         If File.Exists(h & "/supserver/uf90ss.exe") Then
             g.Click(226, 16)
             Assert.True(S.WaitFor(Function() Process.GetProcesses().Any(Function(p) p.Id > 0 AndAlso CmdLine(p.Id).Contains(h & "\supserver\uf90ss.exe"))))
+            ' Its window has the manager's caption; it goes before the next manager starts.
+            Process.GetProcesses().First(Function(p) p.Id > 0 AndAlso CmdLine(p.Id).Contains(h & "\supserver\uf90ss.exe")).Kill()
         End If
         S.Manager(h, "-stop")
     End Sub

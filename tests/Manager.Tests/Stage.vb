@@ -74,14 +74,14 @@ Public Class Stage
     ' The manager's window; Click is relative to its top left corner.
     Public Function Gui(home As String) As Gui
         If Last IsNot Nothing AndAlso Not Last.HasExited Then Last.Kill()
-        Assert.True(WaitFor(Function() Windows("Server Manager") = 0))
+        Assert.True(WaitFor(Function() Windows("Document Server") = 0))
         Dim g As New Gui With {.S = Me}
         Dim psi As New ProcessStartInfo("bash", Root & "/stubs/home/home.sh " & home & " run") With {.UseShellExecute = False}
         psi.EnvironmentVariables("LICPORT") = Port.ToString
         g.P = Process.Start(psi)
         Last = g.P
-        Assert.True(WaitFor(Function() Windows("Server Manager") = 1))
-        Dim geo As String = Run("xdotool", "search --name ""^Server Manager$"" getwindowgeometry --shell")
+        Assert.True(WaitFor(Function() Windows("Document Server") = 1))
+        Dim geo As String = Run("xdotool", "search --name ""^Document Server$"" getwindowgeometry --shell")
         g.X = CInt(Text.RegularExpressions.Regex.Match(geo, "X=(\d+)").Groups(1).Value)
         g.Y = CInt(Text.RegularExpressions.Regex.Match(geo, "Y=(\d+)").Groups(1).Value)
         Threading.Thread.Sleep(1500)

@@ -369,7 +369,9 @@ Public Class SsWindowTests
                 Module1.SaveWindow(F1)
                 Module1.RestoreWindow(F2)
                 Assert.Equal(New Drawing.Rectangle(200, 150, 700, 500), F2.Bounds)
-                Assert.Equal({"Support Server", "Start", "Name", ""}, {F2.Text, F2.btnStart.Text, F2.colDSID.HeaderText, F2.colDSBrowse.HeaderText})
+                Assert.Equal({"Document Server", "Start", "Name", "Build", "Delete"}, {F2.Text, F2.btnStart.Text, F2.colDSID.HeaderText, F2.colDSBrowse.HeaderText, F2.colDSDelete.HeaderText})
+                ' One messages text for both programs: the manager's messages are there too.
+                Assert.Equal("Stop the server?", Module1.GetMsg("FormMain", "msgStopConfirm"))
                 Assert.NotNull(F2.Icon)
             Finally
                 Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\uf90ss.Tests", False)
