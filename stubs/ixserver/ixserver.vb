@@ -1,7 +1,8 @@
 ' Stands in for the document server's web interface, the one ClassHTTP (003_ixtavia) posts to.
 ' Usage: ixserver <port> [folder]. Listens on http://127.0.0.1:<port>/ and works from the folder
 ' (default ./ixserver): users.txt ("login=password" lines), server.ini (only "arc=1" there, a
-' test's own, licenses this client: without it every login answers "arc=0"), files/ (what fl=<name> gives), docs/<library>/<doctype>/<docid> (the documents).
+' test's own, licenses this client: without it every login answers "arc=0"), files/ (what
+' fl=<name> gives), docs/<library>/<doctype>/<docid> (the documents).
 ' Every request is appended to requests.log (cookie, then the fields) so a caller can see it.
 ' a=uf job runs answer by the -reply word in the posted args: pdf, url, href, message, error,
 ' html, or anything else (sent as application/octet-stream).
