@@ -125,7 +125,12 @@ Public Class Connection
             ReDim Preserve buf(buf.Length - 1 + bytesreceived)
             ReDim Preserve recvbuffer(bytesreceived - 1)
             recvbuffer.CopyTo(buf, buf.Length - bytesreceived)
-            ParseBuffer(buf)
+            'One receive may hold more than one whole frame: each is parsed in turn
+            Dim before As Integer
+            Do
+                before = buf.Length
+                ParseBuffer(buf)
+            Loop While buf.Length > 0 And buf.Length < before
             clientSocket = Nothing
             Threading.Thread.Sleep(100)
         End While
@@ -133,7 +138,7 @@ Public Class Connection
             '
             'The other end wants to be disconnected
             '
-            If Sock.Connected Then Sock.Close()
+            Sock.Close()
 
             '
             'Close any open connections to databases
@@ -464,22 +469,17 @@ Public Class Connection
             'Reroute stderr to a file so we can return error messages.
             '
             If Ghostscript.ToLower.Contains("c.exe") Then
-                'Only redirect error messages if we are using the command line version
+                'Only capture error messages if we are using the command line version.
+                'It runs with its own argument list, not through the command shell, so no
+                'field of the request is read by a shell.
                 '
-                Dim comspec As String = Environ("COMSPEC")
-                If comspec = "" Then comspec = "cmd.exe"
-                Dim errfile As String = gstempname & ".err"
-
-                template = template & " 2>" & Chr(34) & errfile & Chr(34)
-                Shell(comspec & " /c " & Chr(34) & Ghostscript & " " & template & Chr(34), vbHide, True)
-                If File.Exists(errfile) Then
-                    Dim errstr As String = isoLatin1.GetString(File.ReadAllBytes(errfile))
-                    File.Delete(errfile)
-                    If errstr > "" Then
-                        ErrorReply(errstr)
-                        File.Delete(pdffilename)
-                        Exit Sub
-                    End If
+                Dim gsproc As Process = Process.Start(New ProcessStartInfo(Ghostscript.Trim(Chr(34)), template) With {.UseShellExecute = False, .CreateNoWindow = True, .RedirectStandardError = True, .StandardErrorEncoding = isoLatin1})
+                Dim errstr As String = gsproc.StandardError.ReadToEnd
+                gsproc.WaitForExit()
+                If errstr > "" Then
+                    ErrorReply(errstr)
+                    File.Delete(pdffilename)
+                    Exit Sub
                 End If
             Else
                 Shell(Ghostscript & " " & template, vbHide, True)
@@ -526,6 +526,9 @@ Public Class Connection
                         output = Compress(output)
                     End If
 
+                    Reply(output)
+                Else
+                    'No page came out: the reply holds no pages, as for a multi-page run
                     Reply(output)
                 End If
             End If
@@ -767,9 +770,11 @@ Public Class Connection
             '
             objConnection.Connect(FaxServer)
 
-            objFax.ConnectedSubmit(objConnection)
-
-            objConnection.Disconnect()
+            Try
+                objFax.ConnectedSubmit(objConnection)
+            Finally
+                objConnection.Disconnect()
+            End Try
 
 
 
@@ -912,6 +917,8 @@ Public Class Connection
             conn = New ADODB.Connection
             If CommandTimeout > 0 Then conn.ConnectionTimeout = CommandTimeout
             conn.Open(Datasource)
+            'A source opened again replaces its earlier connection, which is closed
+            If DBConnections.ContainsKey(Name) Then DBConnections(Name).Close()
             DBConnections(Name) = conn
             'Return success
             Dim errmsg(-1) As Byte

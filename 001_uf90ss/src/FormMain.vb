@@ -66,9 +66,9 @@ Public Class FormMain
                     Stream = System.IO.File.OpenRead(Module2.LogFile)
                     If Stream.Length > 100000 Then
                         ReDim Data(0 To 99999)
-                        ' Logs over 100000 bytes are shown only from a 100000-byte window near the
-                        ' end, so the text box never holds more than that.
-                        Stream.Seek(-100001, System.IO.SeekOrigin.End)
+                        ' Logs over 100000 bytes are shown only from their last 100000 bytes, so
+                        ' the text box never holds more than that.
+                        Stream.Seek(-100000, System.IO.SeekOrigin.End)
                         Stream.Read(Data, 0, 100000)
                         Truncated = True
                     Else

@@ -106,12 +106,13 @@ Public Module Module1
         Listener.Stop()
         Listener = Nothing
 
-        For Each conx In Connections
+        ' A copy is walked, since StopServer and the connections' own workers remove entries too.
+        For Each conx In Connections.ToArray
             If conx.Sock.Connected Then
                 conx.Sock.Close()
             End If
-            conx = Nothing
             Connections.Remove(conx)
+            conx = Nothing
         Next
 
         LogMsg(GetMsg("Main", "logstopped"))
@@ -128,8 +129,8 @@ Public Module Module1
         Initialize()
 
         Try
-            ' If this fails, SettingsKeyRoot stays empty and every registry setting and
-            ' window-position call does nothing.
+            ' If this fails, SettingsKeyRoot stays empty: every registry setting reads as its
+            ' default, and writes and window-position calls do nothing.
             SettingsKeyRoot = DirName(Application.UserAppDataRegistry.Name)
         Catch ex As Exception
         End Try
@@ -320,15 +321,16 @@ Public Module Module1
 
     End Function
 
+    Private sect As String
+    Private fcont As String
+    Private ReadOnly IniLock As New Object
+
     ''' <summary>
-    ''' The last file read is cached by name in static variables, so reading the same file again is
-    ''' served from memory rather than reread from disk; reading a different file replaces the
-    ''' cache.
+    ''' The last file read is cached by name, so reading the same file again is served from memory
+    ''' rather than reread from disk; reading a different file replaces the cache, and WriteINI
+    ''' empties it. The listener, its connections and the window share it, one at a time.
     ''' </summary>
     Public Function ReadINI(ByVal filename As String, ByVal section As String, ByVal name As String, Optional ByVal defval As String = "") As String
-
-        Static sect As String
-        Static fcont As String
 
         Dim part As String
         Dim tmp As String
@@ -336,22 +338,24 @@ Public Module Module1
         Dim i As Integer
         Dim AT As String()
 
-        If System.IO.File.Exists(filename) Then
-            If sect <> filename Then
-                ' A leading CRLF lets the first section header match the same CRLF-plus-bracket
-                ' search as later ones.
-                tmp = vbCrLf & GetFile(filename)
+        SyncLock IniLock
+            If System.IO.File.Exists(filename) Then
+                If sect <> filename Then
+                    ' A leading CRLF lets the first section header match the same CRLF-plus-bracket
+                    ' search as later ones.
+                    tmp = vbCrLf & GetFile(filename)
+                Else
+                    tmp = fcont
+                End If
+                sect = filename
+                fcont = tmp
             Else
-                tmp = fcont
+                ' When no file exists at the path, the argument itself is parsed as INI text.
+                tmp = vbCrLf & filename
+                sect = ""
+                fcont = ""
             End If
-            sect = filename
-            fcont = tmp
-        Else
-            ' When no file exists at the path, the argument itself is parsed as INI text.
-            tmp = vbCrLf & filename
-            sect = ""
-            fcont = ""
-        End If
+        End SyncLock
 
         part = ""
 
@@ -376,8 +380,9 @@ Public Module Module1
                     ' wins.
                     If InStr(LCase(AT(i)), LCase(name) & "=") = 1 Then
                         ' Everything after the first "=" is the value, with the \n, \r and \\
-                        ' escapes written by WriteINI undone.
-                        ReadINI = Replace(Replace(Replace(Mid(AT(i), InStr(AT(i), "=") + 1), "\n", vbLf), "\r", vbCr), "\\", "\")
+                        ' escapes written by WriteINI undone; \\ is held aside first, so "\\n"
+                        ' gives back a backslash and an n.
+                        ReadINI = Replace(Replace(Replace(Replace(Mid(AT(i), InStr(AT(i), "=") + 1), "\\", Chr(0)), "\n", vbLf), "\r", vbCr), Chr(0), "\")
                         Exit Function
                     End If
                 Next i
@@ -458,6 +463,8 @@ Public Module Module1
         ' file with exactly one CRLF.
         content = TrimCRLF(TrimCRLF(first, 3) & vbCrLf & TrimCRLF(part, 3) & vbCrLf & TrimCRLF(last, 3), 3) & vbCrLf
         PutFile(filename, content)
+        ' The next ReadINI reads the file as written.
+        sect = ""
 
     End Sub
 
@@ -513,7 +520,7 @@ Public Module Module1
             ' A minimized window's bounds are not saved, so it restores at its last visible
             ' placement.
             If f.WindowState <> FormWindowState.Minimized Then
-                R = Registry.CurrentUser.CreateSubKey(SettingsKeyRoot & "\" & f.Name & subid)
+                R = Registry.CurrentUser.CreateSubKey(Mid(SettingsKeyRoot, Len(Registry.CurrentUser.Name) + 2) & "\" & f.Name & subid)
                 wvals = f.Left & "," & f.Top & "," & f.Width & "," & f.Height & "," & f.WindowState
                 R.SetValue("window", wvals)
 
@@ -539,7 +546,8 @@ Public Module Module1
         Dim scrW As Integer
         Dim scrH As Integer
 
-        R = Registry.CurrentUser.CreateSubKey(SettingsKeyRoot & "\" & f.Name & subid)
+        ' SettingsKeyRoot starts with the hive's name, which the path below the hive leaves out.
+        R = Registry.CurrentUser.CreateSubKey(Mid(SettingsKeyRoot, Len(Registry.CurrentUser.Name) + 2) & "\" & f.Name & subid)
         wvals = R.GetValue("window")
         ' A missing value comes back as Nothing, which compares equal to "" and takes the default.
         If wvals = "" Then wvals = "100,100,640,480,1"
@@ -650,7 +658,7 @@ Public Module Module1
 
     Public Function GetSetting(ByVal section As String, ByVal name As String, Optional ByVal defval As String = "") As String
 
-        If SettingsKeyRoot = "" Then Return ""
+        If SettingsKeyRoot = "" Then Return defval
 
         If section = "" Then section = "Defaults"
         ' Registry.GetValue returns Nothing when the key is absent, and returns defval only when
@@ -848,11 +856,12 @@ Public Module Module1
         Do
             Try
                 ' FileShare.Read lets the log be viewed while it is being written.
-                Dim log As FileStream = File.Open(LogFile, FileMode.Append, FileAccess.Write, FileShare.Read)
-                log.Write(buf, 0, buf.Length)
-                log.WriteByte(13)
-                log.WriteByte(10)
-                log.Close()
+                ' Using closes the file also when a write fails, before the next try.
+                Using log As FileStream = File.Open(LogFile, FileMode.Append, FileAccess.Write, FileShare.Read)
+                    log.Write(buf, 0, buf.Length)
+                    log.WriteByte(13)
+                    log.WriteByte(10)
+                End Using
                 Exit Do
             Catch ex As Exception
                 Threading.Thread.Sleep(10)

@@ -181,8 +181,8 @@ Module Module1
         InQuotes = False
         InBraces = False
 
-        Replace(Text, "\t", vbTab)
-        Replace(Text, "\n", vbCrLf)
+        Text = Replace(Text, "\t", vbTab)
+        Text = Replace(Text, "\n", vbCrLf)
 
 
         If dlm = "" Then
@@ -287,7 +287,8 @@ Module Module1
             If lines.Length > 0 Then
                 For line = 1 To lines.Length - 1
                     If InStr(LCase(lines(line)), LCase(name) & "=") = 1 Then
-                        ret = Replace(Replace(Replace(Mid(lines(line), InStr(lines(line), "=") + 1), "\n", vbLf), "\r", vbCr), "\\", "\")
+                        ' \\ is held aside while \n and \r are undone, so "\\n" gives back a backslash and an n
+                        ret = Replace(Replace(Replace(Replace(Mid(lines(line), InStr(lines(line), "=") + 1), "\\", Chr(0)), "\n", vbLf), "\r", vbCr), Chr(0), "\")
                         ReadINI = ret
                         Exit Function
                     End If
@@ -360,6 +361,8 @@ Module Module1
                     & vbCrLf
 
         PutFile(filename, AllText)
+        ' the next ReadINI reads the file as written
+        LastReadFM = ""
 
     End Sub
 
@@ -418,7 +421,7 @@ Module Module1
         End If
 
         If f.WindowState <> FormWindowState.Minimized Then
-            R = Registry.CurrentUser.CreateSubKey(SettingsKeyRoot & "\" & f.Name & subid)
+            R = Registry.CurrentUser.CreateSubKey(Mid(SettingsKeyRoot, Len(Registry.CurrentUser.Name) + 2) & "\" & f.Name & subid)
             wSettings = f.Left & "," & f.Top & "," & f.Width & "," & f.Height & "," & f.WindowState
             R.SetValue("window", wSettings)
             For Each obj As Control In f.Controls
@@ -446,7 +449,8 @@ Module Module1
             subid = "-" & subid
         End If
 
-        R = Registry.CurrentUser.CreateSubKey(SettingsKeyRoot & "\" & f.Name & subid)
+        ' SettingsKeyRoot starts with the hive's name, which the path below the hive leaves out
+        R = Registry.CurrentUser.CreateSubKey(Mid(SettingsKeyRoot, Len(Registry.CurrentUser.Name) + 2) & "\" & f.Name & subid)
 
         wSettings = R.GetValue("window")
         If wSettings = "" Then wSettings = "100,100,640,480,1"

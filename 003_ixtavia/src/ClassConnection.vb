@@ -233,17 +233,12 @@ Public Class ClassConnection
             ' Read until the expected number of bytes has arrived.
             If s1 > 0 Then
                 ReDim b(s1 - 1)
-                ' This loop polls Available instead of blocking in Receive, so the socket's
-                ' ReceiveTimeout does not bound the wait here.
+                ' Receive blocks until data comes, within the socket's ReceiveTimeout; a server
+                ' that closes before all of it has come ends the command with a socket error.
                 While totRead < s1
-                    ' While there is data available, collect it
-                    If mySocket.Available > 0 Then
-                        ReDim o(mySocket.Available - 1)
-                        mySocket.Receive(o)
-                        Array.Copy(o, 0, b, totRead, o.Length)
-                        System.Threading.Thread.Sleep(10)
-                        totRead += o.Length
-                    End If
+                    Dim n As Integer = mySocket.Receive(b, totRead, s1 - totRead, SocketFlags.None)
+                    If n = 0 Then Throw New SocketException(SocketError.ConnectionReset)
+                    totRead += n
                 End While
                 r = isoLatin1.GetString(b)
             End If

@@ -68,6 +68,8 @@ Public Class ClassHTTP
         PostData.Clear()
         PostData.Add("li", "1")
         Dim RetVal As String = PostForm()
+        ' PostForm has raised ConnectionError and given "" when the server could not be reached.
+        If RetVal = "" Then Return False
         If InStr(LCase(RetVal), "<form") > 0 Then
             If InStr(LCase(RetVal), "s_userid") > 0 Then
                 RaiseEvent BadLogin()
@@ -101,7 +103,8 @@ Public Class ClassHTTP
         'index into cache to get result.
         For n As Integer = 0 To libs.GetUpperBound(0)
             Dim cachedResultKey As String = libs(n) & vbTab & doctypes(n) & vbTab & docids(n)
-            If Not cachedResults.Contains(cachedResultKey) Then
+            ' A triple that comes twice in one call is asked for once.
+            If Not cachedResults.Contains(cachedResultKey) And Array.IndexOf(nonCachedIds, cachedResultKey) < 0 Then
                 data = data & libs(n).Replace("\", "\\") & "\t"
                 data = data & doctypes(n).Replace("\", "\\") & "\t"
                 data = data & docids(n).Replace("\", "\\") & "\n"
@@ -133,8 +136,8 @@ Public Class ClassHTTP
 
             'Work through the results and refresh the ones that live on the server 
             'If there were noncached ids the results here should be 1 to 1 alignment
-            'with nonCachedIds but no gurantees.
-            For n As Integer = 1 To sresult.Length
+            'with nonCachedIds but no gurantees: characters past the last id are not used.
+            For n As Integer = 1 To Math.Min(sresult.Length, nonCachedIds.Length)
                 If sresult.Substring(n - 1, 1) = "1" Then
                     cachedResults.Add(True, nonCachedIds(n - 1))
                 Else
@@ -400,10 +403,8 @@ Public Class ClassHTTP
     End Sub
 
     Private Function AcceptSDSICertifications(ByVal sender As Object, ByVal certification As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
+        ' Only a certificate that passes the standard checks is accepted, whatever its subject says.
         If sslPolicyErrors = SslPolicyErrors.None Then
-            Return True
-        End If
-        If InStr(certification.Subject, "Synergetic Data Systems") > 0 Then
             Return True
         End If
         Return False

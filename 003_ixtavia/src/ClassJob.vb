@@ -175,9 +175,11 @@ Public Class ClassJob
             f = loginUser
             r = userName
             ' The lowered text is stored back into the Detect, so it stays lowercase for later
-            ' calls and for GetDetects.
+            ' calls and for GetDetects. A regex keeps its case, since \D, \S or \W lowered would
+            ' mean their opposites, and matches ignoring case instead.
+            Dim rxo As RegexOptions = IIf(d.IsCaseInsensitive, RegexOptions.IgnoreCase, RegexOptions.None)
             If d.IsCaseInsensitive Then
-                d.Text = LCase(d.Text)
+                If Not d.IsRegEx Then d.Text = LCase(d.Text)
                 x = LCase(x)
                 a = LCase(a)
                 f = LCase(f)
@@ -196,7 +198,7 @@ Public Class ClassJob
                     ' The regex is unanchored and tested against "process title login" joined by
                     ' spaces. A bad pattern makes New Regex throw to the caller.
                     If d.IsRegEx Then
-                        Dim rx = New Regex(d.Text)
+                        Dim rx = New Regex(d.Text, rxo)
                         If Not rx.Match(x & " " & a & " " & f).Success Then
                             r0 = False
                             Exit For
@@ -212,7 +214,7 @@ Public Class ClassJob
                 Case 1 ' Title
                     nMatchCount += 1
                     If d.IsRegEx Then
-                        Dim rx = New Regex(d.Text)
+                        Dim rx = New Regex(d.Text, rxo)
                         If Not rx.Match(a).Success Then
                             r0 = False
                             Exit For
@@ -226,7 +228,7 @@ Public Class ClassJob
                 Case 2 ' Foreground Process
                     nMatchCount += 1
                     If d.IsRegEx Then
-                        Dim rx = New Regex(d.Text)
+                        Dim rx = New Regex(d.Text, rxo)
                         If Not rx.Match(x).Success Then
                             r0 = False
                             Exit For
@@ -241,7 +243,7 @@ Public Class ClassJob
                 Case 3 ' User ID
                     nMatchCount += 1
                     If d.IsRegEx Then
-                        Dim rx = New Regex(d.Text)
+                        Dim rx = New Regex(d.Text, rxo)
                         If Not rx.Match(f).Success Then
                             r0 = False
                             Exit For
@@ -255,7 +257,7 @@ Public Class ClassJob
                 Case 4 ' User ID
                     nMatchCount += 1
                     If d.IsRegEx Then
-                        Dim rx = New Regex(d.Text)
+                        Dim rx = New Regex(d.Text, rxo)
                         If Not rx.Match(r).Success Then
                             r0 = False
                             Exit For
@@ -412,6 +414,7 @@ Public Class ClassJob
                     r(r.Length - 1) = gb
             End Select
         Next
+        g.Dispose()
         Return r
     End Function
 

@@ -1,12 +1,13 @@
 Public Class FormBrowser
     ''' <summary>
-    ''' Set on DocumentCompleted and cleared on Navigating, so it only reflects the latest
-    ''' navigation.
+    ''' Set on DocumentCompleted of the page itself and cleared on Navigating, so it only reflects
+    ''' the latest navigation. A frame, or the blank page that clears the browser, completing does
+    ''' not set it.
     ''' </summary>
     Private DocumentCompleted As Boolean
 
     Private Sub Browser_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles Browser.DocumentCompleted
-        DocumentCompleted = True
+        If e.Url = Browser.Url And e.Url.ToString <> "about:blank" Then DocumentCompleted = True
     End Sub
 
     Public Sub New()

@@ -65,6 +65,8 @@ Public Class FormWindow
         ' get current settings
         If Not MyJob Is Nothing Then
             Call RestoreWindow(Me, MyJob.Name)
+            ' RestoreWindow has just given the window its full size.
+            FullSize = True
             ' The setting is stored as the string "true" or "false" under "<job name>-lock" and is
             ' converted to Boolean on assignment. A locked window opens full size, an unlocked one
             ' opens rolled up.
@@ -397,7 +399,7 @@ Public Class FormWindow
                 End Select
             Next
         Catch ex As Exception
-
+            MyFormMonitor.LogMsg(MyJob.Name & ": " & ex.Message)
         End Try
 
 
@@ -538,8 +540,8 @@ Public Class FormWindow
                             ' ReDim Preserve x(x.Length) grows the array by one, for example from
                             ' an empty array to length 1.
                             ReDim Preserve libs(libs.Length)
-                            ReDim Preserve doctypes(libs.Length)
-                            ReDim Preserve docids(libs.Length)
+                            ReDim Preserve doctypes(libs.Length - 1)
+                            ReDim Preserve docids(libs.Length - 1)
                             libs(libs.Length - 1) = b.Library
                             doctypes(libs.Length - 1) = b.DocType
                             docids(libs.Length - 1) = docid
@@ -556,8 +558,8 @@ Public Class FormWindow
 
                     If b.Library > "" And b.DocType > "" Then  ' do lookup
                         ReDim Preserve libs(libs.Length)
-                        ReDim Preserve doctypes(libs.Length)
-                        ReDim Preserve docids(libs.Length)
+                        ReDim Preserve doctypes(libs.Length - 1)
+                        ReDim Preserve docids(libs.Length - 1)
                         libs(libs.Length - 1) = b.Library
                         doctypes(libs.Length - 1) = b.DocType
                         docids(libs.Length - 1) = docid

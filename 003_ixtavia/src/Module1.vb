@@ -186,8 +186,8 @@ Module Module1
         itemname = ""
         Dim inquotes As Boolean = False
         Dim bl As Boolean = False
-        Replace(Text, "\t", vbTab)
-        Replace(Text, "\n", vbCrLf)
+        Text = Replace(Text, "\t", vbTab)
+        Text = Replace(Text, "\n", vbCrLf)
         If dlm = "" Then
             Text = Replace(Text, vbTab, " ")
             Do While InStr(Text, "  ") > 0
@@ -281,9 +281,12 @@ Module Module1
                 For j As Integer = 1 To lines.Length - 1
                     If InStr(LCase(lines(j)), LCase(name) & "=") <> 1 Then Continue For
                     Dim b As String = Mid(lines(j), InStr(lines(j), "=") + 1)
+                    ' \\ is held aside while \n and \r are undone, so "\\n" gives back a
+                    ' backslash and an n.
+                    b = Replace(b, "\\", Chr(0))
                     b = Replace(b, "\n", vbLf)
                     b = Replace(b, "\r", vbCr)
-                    b = Replace(b, "\\", "\")
+                    b = Replace(b, Chr(0), "\")
                     Return b
                 Next
             End If
@@ -397,7 +400,8 @@ Module Module1
         End If
         ' A minimized window is not saved, so the last normal or maximized position is kept.
         If f.WindowState = FormWindowState.Minimized Then Exit Sub
-        Dim k As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKeyRoot & "\" & f.Name & subid)
+        ' SettingsKeyRoot starts with the hive's name, which the path below the hive leaves out.
+        Dim k As RegistryKey = Registry.CurrentUser.CreateSubKey(Mid(SettingsKeyRoot, Len(Registry.CurrentUser.Name) + 2) & "\" & f.Name & subid)
         ' Stored as left,top,width,height,state.
         Dim value As String = CStr(f.Left) & "," & CStr(f.Top) & "," & CStr(f.Width) & "," & CStr(f.Height) & "," & CStr(f.WindowState)
         k.SetValue("window", value)
@@ -411,7 +415,7 @@ Module Module1
         If subid > "" Then
             subid = "-" & subid
         End If
-        Dim k As RegistryKey = Registry.CurrentUser.CreateSubKey(SettingsKeyRoot & "\" & f.Name & subid)
+        Dim k As RegistryKey = Registry.CurrentUser.CreateSubKey(Mid(SettingsKeyRoot, Len(Registry.CurrentUser.Name) + 2) & "\" & f.Name & subid)
         Dim value As String = CType(k.GetValue("window"), String)
         If value = "" Then value = "100,100,640,480,1"
         Dim w As Integer = Screen.GetWorkingArea(f).Width

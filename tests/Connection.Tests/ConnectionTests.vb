@@ -132,6 +132,8 @@ Public Class ConnectionTests
         Dim rows = h.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) x.Split(vbTab))
         Assert.Equal({"status", "C", "X"}, rows.Select(Function(x) x(7)))
         Assert.Equal({"id", id, id2}, rows.Select(Function(x) x(0)))
+        ' Job ids take six bytes: from 2^32 on, too.
+        Assert.True(c.GetJobsHistory(4294967296UL, h)) : Assert.StartsWith("id" & vbTab, h)
     End Sub
 
     <Fact>
@@ -147,5 +149,19 @@ Public Class ConnectionTests
         Dim l As New TcpListener(IPAddress.Loopback, 0) : l.Start()
         Dim free = CType(l.LocalEndpoint, IPEndPoint).Port : l.Stop()
         Assert.False(New ClassConnection().Connect("127.0.0.1", free, enumConnectionType.Info, 10))
+        ' A server that closes before all of its announced reply has come: the command fails.
+        l = New TcpListener(IPAddress.Loopback, 0) : l.Start()
+        Dim t = Threading.Tasks.Task.Run(Sub()
+                                              Using sk = l.AcceptSocket()
+                                                  Dim b(99) As Byte
+                                                  sk.Receive(b) : sk.Send(Enc.GetBytes("b" & B4(1)))
+                                                  sk.Receive(b) : sk.Send(Enc.GetBytes("00010abc"))
+                                              End Using
+                                          End Sub)
+        c = New ClassConnection
+        Assert.True(c.Connect("127.0.0.1", CType(l.LocalEndpoint, IPEndPoint).Port, enumConnectionType.Info, 0))
+        Assert.True(Threading.Tasks.Task.Run(Function() c.docmd("uv", r)).Wait(10000))
+        Assert.Equal(1024, c.lastError)
+        l.Stop()
     End Sub
 End Class

@@ -36,6 +36,8 @@ Public Class RuleTests
         Assert.True(Detects("detect 0,2,""~^xter"", detect 0,3,""alice"""))
         Assert.False(Detects("detect 0,1,""Rule Window 7""", "detect 0,2,""ixtavia"""))
         Assert.False(Detects("detect 0,9,""Rule Window 7"""))
+        ' A case-insensitive regex keeps the meaning of its upper-case escapes.
+        Assert.True(Detects("detect 0,1,""^~^RULE WINDOW \S$"""))
     End Sub
 
     <Fact>
@@ -73,8 +75,8 @@ Public Class RuleTests
         Assert.False(Http.TestConnection())
         File.WriteAllText(Path.Combine(D.Srv, "server.ini"), "arc=1")
         ixtavia.My.MySettings.Default.ServerAddress = "http://127.0.0.1:1/ufcgi"
-        Http.TestConnection()
-        Assert.StartsWith("connected badlogin notlicensed error ", seen)
+        Assert.False(Http.TestConnection())
+        Assert.Equal("connected badlogin notlicensed error ", seen)
     End Sub
 
     <Fact>
@@ -84,6 +86,8 @@ Public Class RuleTests
         Dim s As String = ""
         Assert.True(Http.GetRuleFile(s))
         Assert.Equal("ix.rules", Module1.RuleFileName)
+        File.WriteAllText(D.Root & "/a.ini", "[dtc]" & vbCrLf & "airule=C:\\rules\\new.rules" & vbCrLf)
+        Assert.Equal("C:\rules\new.rules", Module1.ReadINI(D.Root & "/a.ini", "dtc", "airule"))
         Assert.StartsWith("[invoice]", s)
         ixtavia.My.MySettings.Default.RuleFile = "missing.rules"
         Assert.False(Http.GetRuleFile(s))
@@ -103,6 +107,8 @@ Public Class RuleTests
         Assert.Equal(before + 1, count())
         Assert.Equal({False, True}, Http.DocsExists({"lib1", "lib1"}, {"inv", "inv"}, {"77", "12345"}))
         Assert.Equal(before + 1, count())
+        ' Two fields with the same library and doctype take the same id: asked for once.
+        Assert.Equal({False, False}, Http.DocsExists({"lib1", "lib1"}, {"inv", "inv"}, {"88", "88"}))
         Assert.True(Http.DocExists("lib1", "inv", "12345"))
         Dim b As New ClassJob.UserButton With {.Caption = "C", .ParseValue = "*"}
         Assert.Equal("ABC", Http.ParseValue(New ClassJob With {.Name = "invoice"}, b, "*", " abc" & vbLf & "x"))

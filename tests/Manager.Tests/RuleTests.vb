@@ -33,6 +33,17 @@ Public Class RuleTests
         End Using
     End Sub
 
+    ' The INI files the toolbar and the messages rest on: a value comes back as written, also
+    ' right after a write to the file last read.
+    <Fact>
+    Public Sub IniValuesReadBackAsWritten()
+        Dim ini As String = S.NewHome() & "/uf90d.ini"
+        WriteINI(ini, "apache", "port", "8284")
+        Assert.Equal("8284", ReadINI(ini, "apache", "port"))
+        WriteINI(ini, "apache", "docs", "C:\web\new\root")
+        Assert.Equal("C:\web\new\root", ReadINI(ini, "apache", "docs"))
+    End Sub
+
     <Fact>
     Public Sub LicFileWrittenAndReadBack()
         HomeFolder = S.NewHome()

@@ -208,6 +208,8 @@ Public Class SsTransactionTests
         Assert.Equal({"72x36", "72x36"}, Pg.Select(AddressOf Size))
         Dim R As Byte() = Srv.Ask(Gs(Ss.L1.GetString(Ionic.Zlib.ZlibStream.CompressBuffer(Ss.L1.GetBytes(Pdf()))), "png16m", "0", 72, 100, "1", "2"))
         Assert.Equal({"100x100"}, Ss.Pages(Ionic.Zlib.ZlibStream.UncompressBuffer(R)).Select(AddressOf Size))
+        ' A single page that Ghostscript could not render still gets its reply, with no page.
+        Assert.Empty(Srv.Ask(Gs("not a pdf", "png16m", "0", 72)))
     End Sub
 
     <Fact>
@@ -347,8 +349,11 @@ Public Class SsWindowTests
             Assert.Equal({"a", "b", Nothing}, F.DataSources.Rows.Cast(Of DataGridViewRow).Select(Function(R) R.Cells(0).Value))
             Fire(F, "DataSources_CellClick", New DataGridViewCellEventArgs(3, 0))
             F.txtPort.Text = "4321"
+            F.txtGhostscript.Text = "C:\gs\new\gswin64c.exe"
             F.chkLogDetail.Checked = False
             Fire(F, "btnSave_Click")
+            ' What was saved is read back as saved, by the server's next request as by the window.
+            Assert.Equal({"4321", "C:\gs\new\gswin64c.exe"}, {Module1.ReadINI(Ini, "Config", "port"), Module1.ReadINI(Ini, "Config", "ghostscript")})
             Dim Saved As String = File.ReadAllText(Ini)
             Assert.Contains("port=4321" & vbCrLf, Saved)
             Assert.Contains("logdetail=0" & vbCrLf, Saved)
@@ -363,7 +368,7 @@ Public Class SsWindowTests
     Public Sub S12_PlacementAndCaptionsComeBack_HelpOpens()
         Using S As New Ss, F1 As New FormMain, F2 As New FormMain
             Init(S)
-            Module1.SettingsKeyRoot = "Software\uf90ss.Tests"
+            Module1.SettingsKeyRoot = "HKEY_CURRENT_USER\Software\uf90ss.Tests"
             Try
                 F1.SetBounds(200, 150, 700, 500)
                 Module1.SaveWindow(F1)
@@ -377,6 +382,8 @@ Public Class SsWindowTests
                 Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\uf90ss.Tests", False)
                 Module1.SettingsKeyRoot = ""
             End Try
+            ' With no settings key the registry settings read as their defaults (the port in Main).
+            Assert.Equal("27291", Module1.GetSetting("Default", "port", "27291"))
             Fire(F2, "btnHelp_Click")
             Ss.Until(Function() File.Exists(S.Dir & "/opened.txt"))
             Assert.EndsWith("/uf90ss.chm", File.ReadAllText(S.Dir & "/opened.txt").Trim)
