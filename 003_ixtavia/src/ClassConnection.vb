@@ -198,7 +198,7 @@ Public Class ClassConnection
     ' Function to execute the command, and pick up the output if the command should return
     ' any.
     Public Function docmd(ByVal s As String, ByRef r As String, Optional ByVal SendLengthHeader As Boolean = True) As Boolean
-        r = "" : Dim l(4) As Byte : Dim s1 As UInt32 : Dim o(), b() As Byte
+        r = "" : Dim l(4) As Byte : Dim s1 As UInt32 : Dim b() As Byte
         Dim cmd As Byte() = isoLatin1.GetBytes(s)
         Dim cmdLen(4) As Byte
         Dim totRead As Long

@@ -351,8 +351,9 @@ Public Class SsWindowTests
             F.txtPort.Text = "4321"
             F.txtGhostscript.Text = "C:\gs\new\gswin64c.exe"
             F.chkLogDetail.Checked = False
+            ' A request reads the config, the window saves it, and the next request reads what was saved.
+            Assert.Equal("1234", Module1.ReadINI(Ini, "Config", "port"))
             Fire(F, "btnSave_Click")
-            ' What was saved is read back as saved, by the server's next request as by the window.
             Assert.Equal({"4321", "C:\gs\new\gswin64c.exe"}, {Module1.ReadINI(Ini, "Config", "port"), Module1.ReadINI(Ini, "Config", "ghostscript")})
             Dim Saved As String = File.ReadAllText(Ini)
             Assert.Contains("port=4321" & vbCrLf, Saved)
