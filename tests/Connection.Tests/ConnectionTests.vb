@@ -151,7 +151,7 @@ Public Class ConnectionTests
         Assert.False(New ClassConnection().Connect("127.0.0.1", free, enumConnectionType.Info, 10))
         ' A server that closes before all of its announced reply has come: the command fails.
         l = New TcpListener(IPAddress.Loopback, 0) : l.Start()
-        Dim t = Threading.Tasks.Task.Run(Sub()
+        Threading.Tasks.Task.Run(Sub()
                                               Using sk = l.AcceptSocket()
                                                   Dim b(99) As Byte
                                                   sk.Receive(b) : sk.Send(Enc.GetBytes("b" & B4(1)))
