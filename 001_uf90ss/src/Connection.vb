@@ -24,8 +24,8 @@ Public Class Connection
         Dim starttime As Date
         Try
             Dim hdrlen As UInt32
-            Dim offset As UInt32
-            Dim encodedLen(-1) As Byte
+            Dim remaining As UInt32
+            Dim jobBytes(-1) As Byte
             Dim trans(-1) As Byte
 
             hdrlen = 0
@@ -36,16 +36,16 @@ Public Class Connection
             hdrlen = Dec4(buf)
             If buf.Length < hdrlen + 4 Then Exit Sub
 
-            ReDim Preserve encodedLen(3)
-            System.Buffer.BlockCopy(buf, 4, encodedLen, 0, 4)
-            jobno = Dec4(encodedLen)
+            ReDim Preserve jobBytes(3)
+            System.Buffer.BlockCopy(buf, 4, jobBytes, 0, 4)
+            jobno = Dec4(jobBytes)
 
             ReDim Preserve trans(hdrlen - 5)
             System.Buffer.BlockCopy(buf, 8, trans, 0, hdrlen - 4)
             If buf.Length > 4 + hdrlen Then
-                offset = buf.Length - hdrlen - 4
-                Buffer.BlockCopy(buf, 4 + hdrlen, buf, 0, offset)
-                ReDim Preserve buf(offset - 1)
+                remaining = buf.Length - hdrlen - 4
+                Buffer.BlockCopy(buf, 4 + hdrlen, buf, 0, remaining)
+                ReDim Preserve buf(remaining - 1)
             Else
                 ReDim Preserve buf(-1)
             End If
@@ -229,7 +229,7 @@ Public Class Connection
 
         '
         Dim infile As String = Trim(Mid(hdr, 2, 64))
-        Dim outfile As String = Trim(Mid(hdr, 66, 5))
+        Dim outtype As String = Trim(Mid(hdr, 66, 5))
         Dim MagickType As Byte() = isoLatin1.GetBytes(Mid(hdr, 1, 3).ToCharArray)
         Dim width As Long = Dec3(isoLatin1.GetBytes(Mid(hdr, 71, 3).ToCharArray))
         Dim height As Long = Dec3(isoLatin1.GetBytes(Mid(hdr, 74, 3).ToCharArray))
@@ -250,7 +250,7 @@ Public Class Connection
             Exit Sub
         End If
 
-        LogMsg(jobno & ":" & infile & "=" & outfile & "," & width & "x" & height)
+        LogMsg(jobno & ":" & infile & "=" & outtype & "," & width & "x" & height)
 
         Try
 
@@ -269,9 +269,9 @@ Public Class Connection
 
             'The output file could be temporary.  Let's build a name for it
             If multiple Then
-                outfilename = TempFolder & Guid.NewGuid.ToString & "-%d." & outfile
+                outfilename = TempFolder & Guid.NewGuid.ToString & "-%d." & outtype
             Else
-                outfilename = TempFolder & Guid.NewGuid.ToString & "." & outfile
+                outfilename = TempFolder & Guid.NewGuid.ToString & "." & outtype
             End If
 
             'Make sure the template does not contain redirection.
@@ -493,15 +493,15 @@ Public Class Connection
                 Dim data(-1) As Byte
                 Dim pageno As Integer = 1
                 Dim filename As String
-                Dim fcnt As Integer = 0
+                Dim offset As Integer = 0
                 filename = gstempfilename.Replace("%d", CStr(pageno))
                 Do While (File.Exists(filename))
 
                     data = File.ReadAllBytes(filename)
-                    ReDim Preserve output(fcnt + 4 + data.Length - 1)
-                    Buffer.BlockCopy(Bin4(data.Length), 0, output, fcnt, 4)
-                    Buffer.BlockCopy(data, 0, output, fcnt + 4, data.Length)
-                    fcnt += 4 + data.Length
+                    ReDim Preserve output(offset + 4 + data.Length - 1)
+                    Buffer.BlockCopy(Bin4(data.Length), 0, output, offset, 4)
+                    Buffer.BlockCopy(data, 0, output, offset + 4, data.Length)
+                    offset += 4 + data.Length
                     File.Delete(filename)
                     pageno += 1
                     filename = gstempfilename.Replace("%d", CStr(pageno))
@@ -576,7 +576,6 @@ Public Class Connection
 
             'Tag field
             tags = Mid(recipdata, 3, fieldlen)
-            Dim filetags As String = tags
             recipdata = Mid(recipdata, 3 + fieldlen)
 
             'File field
@@ -584,7 +583,7 @@ Public Class Connection
             filename = Mid(recipdata, 3, fieldlen)
             recipdata = Mid(recipdata, 3 + fieldlen)
 
-            LogMsg(jobno & ":fax=" & filename & "," & RecipName & ", tags=" & filetags)
+            LogMsg(jobno & ":fax=" & filename & "," & RecipName & ", tags=" & tags)
             '
             'Write the file out to our temp folder
             '
@@ -800,7 +799,7 @@ Public Class Connection
 
 
         Dim infilename As String
-        Dim filename As String = Trim(Mid(hdr, 2, 128))
+        Dim fontfile As String = Trim(Mid(hdr, 2, 128))
         Dim width As Integer = Dec3(isoLatin1.GetBytes(Mid(hdr, 130, 3).ToCharArray))
         Dim height As Integer = Dec3(isoLatin1.GetBytes(Mid(hdr, 133, 3).ToCharArray))
         Dim cmp As String = Mid(hdr, 136, 1)
@@ -845,7 +844,7 @@ Public Class Connection
 
             template = template & " -size " & width & "x" & height
             template = template & " -density " & Density
-            template = template & " -font " & Chr(34) & filename & Chr(34)
+            template = template & " -font " & Chr(34) & fontfile & Chr(34)
 
             If color > "" Then
                 template = template & " -type TrueColor -fill " & color
@@ -887,12 +886,12 @@ Public Class Connection
 
     Private Sub DoDBConnect(trans() As Byte)
 
-        Dim Response(-1) As Byte
+        Dim inbuffer(-1) As Byte
         Dim hdr As String = ""
         Dim conn As ADODB.Connection
 
         'Decode the first part of the transmission
-        SplitTrans(trans, 50, hdr, Response)
+        SplitTrans(trans, 50, hdr, inbuffer)
 
         '
         'Copy out the header structure
@@ -921,8 +920,7 @@ Public Class Connection
             If DBConnections.ContainsKey(Name) Then DBConnections(Name).Close()
             DBConnections(Name) = conn
             'Return success
-            Dim errmsg(-1) As Byte
-            Reply(errmsg)
+            Reply(New Byte() {})
         Catch ex As Exception
             '
             'Send an error message back

@@ -13,7 +13,7 @@ Public Class FormMain
         Const Delimiters As String = vbCrLf
         Dim Row As DataGridViewRow
         Dim Source As String
-        Dim Provider As String
+        Dim ConnectionString As String
         Dim Marker As Integer
         ' Started with "start", the form stays minimized and hidden (see VisibleChanged) and loads
         ' no settings or timers.
@@ -37,11 +37,11 @@ Public Class FormMain
                     ' Split at the first "=" only, so a connection string containing "=" survives:
                     ' "main=Provider=P;Data Source=D" gives "main" and "Provider=P;Data Source=D".
                     ' Lines without "=" or starting with it are skipped.
-                    Provider = Item.Substring(Marker + 1)
+                    ConnectionString = Item.Substring(Marker + 1)
                     Row = New DataGridViewRow
                     Row.CreateCells(Me.DataSources)
                     Row.Cells(0).Value = Source
-                    Row.Cells(1).Value = Provider
+                    Row.Cells(1).Value = ConnectionString
                     Me.DataSources.Rows.Add(Row)
                 End If
             Next
@@ -213,7 +213,7 @@ Public Class FormMain
     ''' TimerConfig has AutoReset off and runs on the UI thread through SynchronizingObject, so this
     ''' runs once, 500 ms after Load enables it.
     ''' </summary>
-    Private Sub Timer1_Elapsed(sender As System.Object, e As System.Timers.ElapsedEventArgs) Handles TimerConfig.Elapsed
+    Private Sub TimerConfig_Elapsed(sender As System.Object, e As System.Timers.ElapsedEventArgs) Handles TimerConfig.Elapsed
         Call Me.EnableButtons()
         Call Me.ForceAvailableRow()
     End Sub

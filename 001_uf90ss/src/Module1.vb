@@ -262,13 +262,13 @@ Public Module Module1
         iscomplex = False
 
         ' Literal \t and \n escapes are expanded across the whole remaining text on every call.
-        Text = Replace(Text, "\t", Chr(9))
+        Text = Replace(Text, "\t", vbTab)
         Text = Replace(Text, "\n", vbCrLf)
 
         ' An empty delimiter means whitespace splitting: tabs become spaces, runs of spaces
         ' collapse to one, and the ends are trimmed.
         If dlm = "" Then
-            Text = Replace(Text, Chr(9), " ")
+            Text = Replace(Text, vbTab, " ")
             Do While InStr(Text, "  ") > 0
                 Text = Replace(Text, "  ", " ")
             Loop
@@ -321,8 +321,8 @@ Public Module Module1
 
     End Function
 
-    Private sect As String
-    Private fcont As String
+    Private iniName As String
+    Private iniContents As String
     Private ReadOnly IniLock As New Object
 
     ''' <summary>
@@ -340,20 +340,20 @@ Public Module Module1
 
         SyncLock IniLock
             If System.IO.File.Exists(filename) Then
-                If sect <> filename Then
+                If iniName <> filename Then
                     ' A leading CRLF lets the first section header match the same CRLF-plus-bracket
                     ' search as later ones.
                     tmp = vbCrLf & GetFile(filename)
                 Else
-                    tmp = fcont
+                    tmp = iniContents
                 End If
-                sect = filename
-                fcont = tmp
+                iniName = filename
+                iniContents = tmp
             Else
                 ' When no file exists at the path, the argument itself is parsed as INI text.
                 tmp = vbCrLf & filename
-                sect = ""
-                fcont = ""
+                iniName = ""
+                iniContents = ""
             End If
         End SyncLock
 
@@ -464,22 +464,20 @@ Public Module Module1
         content = TrimCRLF(TrimCRLF(first, 3) & vbCrLf & TrimCRLF(part, 3) & vbCrLf & TrimCRLF(last, 3), 3) & vbCrLf
         PutFile(filename, content)
         ' The next ReadINI reads the file as written.
-        sect = ""
+        iniName = ""
 
     End Sub
 
     Public Function GetFile(ByVal filename As String) As String
         GetFile = ""
         ' Code page 1252 maps one byte to one character both ways.
-        Dim v As Encoding = isoLatin1
         If File.Exists(filename) Then
-            GetFile = v.GetString(IO.File.ReadAllBytes(filename))
+            GetFile = isoLatin1.GetString(IO.File.ReadAllBytes(filename))
         End If
     End Function
 
     Public Sub PutFile(ByVal filename As String, ByVal content As String)
-        Dim v As Encoding = isoLatin1
-        IO.File.WriteAllBytes(filename, v.GetBytes(content))
+        IO.File.WriteAllBytes(filename, isoLatin1.GetBytes(content))
     End Sub
 
     ''' <summary>
@@ -565,7 +563,7 @@ Public Module Module1
             f.Height = Val(part(3))
             ' The stored state is the FormWindowState number; 1 is Minimized, which is never
             ' applied, so a window always reopens Normal or Maximized.
-            If Val(part(4)) <> 1 Then f.WindowState = Val(part(4))
+            If Val(part(4)) <> FormWindowState.Minimized Then f.WindowState = Val(part(4))
             If f.WindowState = FormWindowState.Minimized Then f.WindowState = FormWindowState.Normal
             ' Size is clamped to the working area, then the window moves back if its centre lies
             ' off screen. With a working width of 1280, Left 1000 and Width 640 put the centre at
@@ -596,7 +594,6 @@ Public Module Module1
 
         Dim MF As String
         Dim c As String
-        Dim t As String
         Dim tip As String
 
         MF = MsgsFile
@@ -609,8 +606,7 @@ Public Module Module1
             If c > "" Then Container.Text = c
             tip = GetMsg(FormName, Container.Name & "_tip", "")
             If tip > "" Then
-                t = TypeName(Container).ToLower
-                Select Case t
+                Select Case TypeName(Container).ToLower
                     Case "toolstripbutton"
                         Dim tb As New ToolStripButton
                         tb.ToolTipText = tip
@@ -663,9 +659,9 @@ Public Module Module1
         If section = "" Then section = "Defaults"
         ' Registry.GetValue returns Nothing when the key is absent, and returns defval only when
         ' the value is absent.
-        Dim x As Object = Registry.GetValue(SettingsKeyRoot & "\" & section, name, defval)
-        If x Is Nothing Then x = defval
-        Return x.ToString
+        Dim value As Object = Registry.GetValue(SettingsKeyRoot & "\" & section, name, defval)
+        If value Is Nothing Then value = defval
+        Return value.ToString
 
     End Function
 
@@ -822,12 +818,12 @@ Public Module Module1
 
     Public Function ServerPID() As Integer
 
-        Dim i As String
+        Dim pidText As String
 
         ' A missing or unparsable PID file gives 0, which IsServerRunning treats as not running.
-        i = GetFile(PidFile)
+        pidText = GetFile(PidFile)
         Try
-            Return Int32.Parse(i)
+            Return Int32.Parse(pidText)
         Catch ex As Exception
         End Try
 
