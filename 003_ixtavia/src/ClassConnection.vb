@@ -198,7 +198,7 @@ Public Class ClassConnection
     ' Function to execute the command, and pick up the output if the command should return
     ' any.
     Public Function docmd(ByVal s As String, ByRef r As String, Optional ByVal SendLengthHeader As Boolean = True) As Boolean
-        r = "" : Dim l(4) As Byte : Dim s1 As UInt32 : Dim b() As Byte
+        r = "" : Dim replyHeader(4) As Byte : Dim replyLength As UInt32 : Dim b() As Byte
         Dim cmd As Byte() = isoLatin1.GetBytes(s)
         Dim cmdLen(4) As Byte
         Dim totRead As Long
@@ -217,26 +217,26 @@ Public Class ClassConnection
             mySocket.Send(cmd)
 
             ' Get the return value
-            mySocket.Receive(l)
+            mySocket.Receive(replyHeader)
 
             ' Determine the length and/or errorstring of the returned results
-            Select Case Convert.ToChar(l(0))
+            Select Case Convert.ToChar(replyHeader(0))
                 Case "e"c
-                    lastError = Val(isoLatin1.GetString(l, 1, 4))
+                    lastError = Val(isoLatin1.GetString(replyHeader, 1, 4))
                     lastErrorMessage = ErrorMessage(lastError)
                     Return False
                 Case "b"c
-                    s1 = dec(l, 1, 4)
+                    replyLength = dec(replyHeader, 1, 4)
                 Case Else ' C/C++ client
-                    s1 = Val(isoLatin1.GetString(l))
+                    replyLength = Val(isoLatin1.GetString(replyHeader))
             End Select
             ' Read until the expected number of bytes has arrived.
-            If s1 > 0 Then
-                ReDim b(s1 - 1)
+            If replyLength > 0 Then
+                ReDim b(replyLength - 1)
                 ' Receive blocks until data comes, within the socket's ReceiveTimeout; a server
                 ' that closes before all of it has come ends the command with a socket error.
-                While totRead < s1
-                    Dim n As Integer = mySocket.Receive(b, totRead, s1 - totRead, SocketFlags.None)
+                While totRead < replyLength
+                    Dim n As Integer = mySocket.Receive(b, totRead, replyLength - totRead, SocketFlags.None)
                     If n = 0 Then Throw New SocketException(SocketError.ConnectionReset)
                     totRead += n
                 End While

@@ -267,9 +267,7 @@ Public Class ClassHTTP
         End If
 
         If Client.ResponseHeaders Is Nothing Then
-            Dim strMsg As String
-            strMsg = GetMsg("Main", "msgNoResponse")
-            MsgBox(strMsg, MsgBoxStyle.Exclamation, ErrorTitle)
+            MsgBox(GetMsg("Main", "msgNoResponse"), MsgBoxStyle.Exclamation, ErrorTitle)
             Return ""
         End If
 
@@ -315,9 +313,7 @@ Public Class ClassHTTP
 
 
         If Client.ResponseHeaders Is Nothing Then
-            Dim strMsg As String
-            strMsg = GetMsg("Main", "msgNoResponse")
-            MsgBox(strMsg, MsgBoxStyle.Exclamation, ErrorTitle)
+            MsgBox(GetMsg("Main", "msgNoResponse"), MsgBoxStyle.Exclamation, ErrorTitle)
             Return False
         End If
 
@@ -402,7 +398,7 @@ Public Class ClassHTTP
         End With
     End Sub
 
-    Private Function AcceptSDSICertifications(ByVal sender As Object, ByVal certification As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
+    Private Function AcceptSDSICertifications(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
         ' Only a certificate that passes the standard checks is accepted, whatever its subject says.
         If sslPolicyErrors = SslPolicyErrors.None Then
             Return True

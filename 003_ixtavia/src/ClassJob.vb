@@ -19,8 +19,6 @@ Public Class ClassJob
         DragDropTarget
         ActionButton
         TitleBar
-        Text = DragDropTarget
-        Button = ActionButton
     End Enum
     Public Class UserButton
         Public Property Caption As String
@@ -55,7 +53,7 @@ Public Class ClassJob
     Sub ParseRuleSet()
         Me.Title = Name
         Dim s = Me.RuleSet
-        Dim l = ""
+        Dim currentPanel = ""
         ' A line ending in a backslash continues on the next line, with that line's leading spaces
         ' (not tabs) dropped. For example, "a \" followed by "   b" becomes "a b".
         Dim n = InStr(s, "\" & vbLf)
@@ -66,40 +64,40 @@ Public Class ClassJob
             s = u & v
             n = InStr(s, "\" & vbLf)
         Loop
-        Dim q() = Split(s, vbLf)
-        For Each t In q
-            t = t.TrimStart(" ", vbTab)
-            If t.ToLower.StartsWith("detect ") Then
-                Call Me.AddDetect(t)
+        Dim lines() = Split(s, vbLf)
+        For Each line In lines
+            line = line.TrimStart(" ", vbTab)
+            If line.ToLower.StartsWith("detect ") Then
+                Call Me.AddDetect(line)
             End If
-            If t.ToLower.StartsWith("title ") Then
-                t = Trim(Mid(t, 6))
-                t = t.Trim(Chr(34))
-                Me.Title = t
+            If line.ToLower.StartsWith("title ") Then
+                line = Trim(Mid(line, 6))
+                line = line.Trim(Chr(34))
+                Me.Title = line
             End If
             ' The latest panel or dtcpanel line sets the panel for every button line after it,
             ' until the next such line.
-            If t.ToLower.StartsWith("panel ") Then
-                l = Trim(Mid(t, 6))
-                l = l.Trim(Chr(34))
+            If line.ToLower.StartsWith("panel ") Then
+                currentPanel = Trim(Mid(line, 6))
+                currentPanel = currentPanel.Trim(Chr(34))
             End If
-            If t.ToLower.StartsWith("dtcpanel ") Then
-                l = Trim(Mid(t, 9))
-                l = l.Trim(Chr(34))
+            If line.ToLower.StartsWith("dtcpanel ") Then
+                currentPanel = Trim(Mid(line, 9))
+                currentPanel = currentPanel.Trim(Chr(34))
             End If
-            If t.ToLower.StartsWith("helpfile ") Then
-                Me.HelpFile = Trim(Mid(t, 9))
+            If line.ToLower.StartsWith("helpfile ") Then
+                Me.HelpFile = Trim(Mid(line, 9))
                 Me.HelpFile = Me.HelpFile.Trim(Chr(34))
             End If
-            If t.ToLower.StartsWith("dtchelpfile ") Then
-                Me.HelpFile = Trim(Mid(t, 12))
+            If line.ToLower.StartsWith("dtchelpfile ") Then
+                Me.HelpFile = Trim(Mid(line, 12))
                 Me.HelpFile = Me.HelpFile.Trim(Chr(34))
             End If
-            If t.ToLower.StartsWith("button ") Then
-                Me.AddButton(t, l)
+            If line.ToLower.StartsWith("button ") Then
+                Me.AddButton(line, currentPanel)
             End If
-            If t.ToLower.StartsWith("dtcbutton ") Then
-                Me.AddButton(t, l)
+            If line.ToLower.StartsWith("dtcbutton ") Then
+                Me.AddButton(line, currentPanel)
             End If
         Next
         AttachedWindow.BuildUI(Me)
@@ -145,50 +143,50 @@ Public Class ClassJob
     End Function
 
     Function PerformDetects(ByVal win As ManagedWinapi.Windows.SystemWindow) As Boolean
-        Dim x = ""
-        Dim a = ""
-        Dim t = ""
-        Dim f = ""
-        Dim m = ""
-        Dim r = ""
+        Dim procText = ""
+        Dim titleText = ""
+        Dim windowTitle = ""
+        Dim loginText = ""
+        Dim processName = ""
+        Dim userText = ""
         Dim loginUser = ""
         Dim userName = ""
         ' If MainModule throws, the title, login and user name set earlier in this block are kept,
         ' and only the process falls back to ProcessName.
         Try
-            t = win.Title
+            windowTitle = win.Title
             loginUser = My.Settings.Login
             userName = My.User.Name
-            m = win.Process.MainModule.ModuleName
+            processName = win.Process.MainModule.ModuleName
         Catch ex As Exception
             Try
-                m = win.Process.ProcessName
+                processName = win.Process.ProcessName
             Catch ex0 As Exception
                 Return False
             End Try
         End Try
-        Dim r0 = True
+        Dim allMatched = True
         Dim nMatchCount = 0
         For Each d As Detect In Detects
-            x = m
-            a = t
-            f = loginUser
-            r = userName
+            procText = processName
+            titleText = windowTitle
+            loginText = loginUser
+            userText = userName
             ' The lowered text is stored back into the Detect, so it stays lowercase for later
             ' calls and for GetDetects. A regex keeps its case, since \D, \S or \W lowered would
             ' mean their opposites, and matches ignoring case instead.
             Dim rxo As RegexOptions = IIf(d.IsCaseInsensitive, RegexOptions.IgnoreCase, RegexOptions.None)
             If d.IsCaseInsensitive Then
                 If Not d.IsRegEx Then d.Text = LCase(d.Text)
-                x = LCase(x)
-                a = LCase(a)
-                f = LCase(f)
-                r = LCase(r)
+                procText = LCase(procText)
+                titleText = LCase(titleText)
+                loginText = LCase(loginText)
+                userText = LCase(userText)
             End If
             ' ProcessName has no ".exe", so the suffix is added whenever the rule text mentions
             ' ".exe".
             If InStr(LCase(d.Text), ".exe") > 0 Then
-                If InStr(LCase(x), ".exe") = 0 Then x &= ".exe"
+                If InStr(LCase(procText), ".exe") = 0 Then procText &= ".exe"
             End If
             ' Every counted detect must match, and the first failure ends the loop. A row outside
             ' 0 to 4 is skipped and not counted.
@@ -199,15 +197,15 @@ Public Class ClassJob
                     ' spaces. A bad pattern makes New Regex throw to the caller.
                     If d.IsRegEx Then
                         Dim rx = New Regex(d.Text, rxo)
-                        If Not rx.Match(x & " " & a & " " & f).Success Then
-                            r0 = False
+                        If Not rx.Match(procText & " " & titleText & " " & loginText).Success Then
+                            allMatched = False
                             Exit For
                         End If
                     Else
                         ' A plain row-0 rule must equal the whole process, title or login, not the
                         ' user name.
-                        If Not (x = d.Text Or a = d.Text Or f = d.Text) Then
-                            r0 = False
+                        If Not (procText = d.Text Or titleText = d.Text Or loginText = d.Text) Then
+                            allMatched = False
                             Exit For
                         End If
                     End If
@@ -215,13 +213,13 @@ Public Class ClassJob
                     nMatchCount += 1
                     If d.IsRegEx Then
                         Dim rx = New Regex(d.Text, rxo)
-                        If Not rx.Match(a).Success Then
-                            r0 = False
+                        If Not rx.Match(titleText).Success Then
+                            allMatched = False
                             Exit For
                         End If
                     Else
-                        If Not (a = d.Text) Then
-                            r0 = False
+                        If Not (titleText = d.Text) Then
+                            allMatched = False
                             Exit For
                         End If
                     End If
@@ -229,13 +227,13 @@ Public Class ClassJob
                     nMatchCount += 1
                     If d.IsRegEx Then
                         Dim rx = New Regex(d.Text, rxo)
-                        If Not rx.Match(x).Success Then
-                            r0 = False
+                        If Not rx.Match(procText).Success Then
+                            allMatched = False
                             Exit For
                         End If
                     Else
-                        If Not (x = d.Text) Then
-                            r0 = False
+                        If Not (procText = d.Text) Then
+                            allMatched = False
                             Exit For
                         End If
                     End If
@@ -244,13 +242,13 @@ Public Class ClassJob
                     nMatchCount += 1
                     If d.IsRegEx Then
                         Dim rx = New Regex(d.Text, rxo)
-                        If Not rx.Match(f).Success Then
-                            r0 = False
+                        If Not rx.Match(loginText).Success Then
+                            allMatched = False
                             Exit For
                         End If
                     Else
-                        If Not (f = d.Text) Then
-                            r0 = False
+                        If Not (loginText = d.Text) Then
+                            allMatched = False
                             Exit For
                         End If
                     End If
@@ -258,19 +256,19 @@ Public Class ClassJob
                     nMatchCount += 1
                     If d.IsRegEx Then
                         Dim rx = New Regex(d.Text, rxo)
-                        If Not rx.Match(r).Success Then
-                            r0 = False
+                        If Not rx.Match(userText).Success Then
+                            allMatched = False
                             Exit For
                         End If
                     Else
-                        If Not (r = d.Text) Then
-                            r0 = False
+                        If Not (userText = d.Text) Then
+                            allMatched = False
                             Exit For
                         End If
                     End If
             End Select
         Next
-        If Not r0 Then
+        If Not allMatched Then
             Return False
         End If
         ' A job whose detects all have unknown rows never matches.
@@ -284,39 +282,39 @@ Public Class ClassJob
         ' The first element is both the default name and the caption. A later "name" option
         ' changes Name but not Caption.
         line = Trim(Mid(line, InStr(line, " ")))
-        Dim t = ""
-        Dim s = ""
-        Dim n = ""
-        NextElement(line, n, ",")
+        Dim token = ""
+        Dim value = ""
+        Dim firstElement = ""
+        NextElement(line, firstElement, ",")
         Dim u As New UserButton
         u.Panel = panel
-        u.Name = n
-        u.Caption = n
+        u.Name = firstElement
+        u.Caption = firstElement
         u.ButtonType = UserButtonTypes.ClipboardMonitor
         u.ParseValue = ""
         ' The loop relies on NextElement taking each element off the line until it is empty.
         Do While line > ""
-            NextElement(line, t, ",")
-            s = GetOption(t, "name")
-            If s > "" Then u.Name = s
-            s = GetOption(t, "args")
-            If s > "" Then u.Args = s
-            s = GetOption(t, "style")
-            If s > "" Then
+            NextElement(line, token, ",")
+            value = GetOption(token, "name")
+            If value > "" Then u.Name = value
+            value = GetOption(token, "args")
+            If value > "" Then u.Args = value
+            value = GetOption(token, "style")
+            If value > "" Then
                 ' An unknown style falls back to the clipboard monitor.
-                Select Case LCase(s)
+                Select Case LCase(value)
                     Case "clipboard"
                         u.ButtonType = UserButtonTypes.ClipboardMonitor
                     Case "nbclipboard"
                         u.ButtonType = UserButtonTypes.ClipboardMonitor
                         u.NoButton = True
                     Case "text"
-                        u.ButtonType = UserButtonTypes.Text
+                        u.ButtonType = UserButtonTypes.DragDropTarget
                     Case "nbtext"
-                        u.ButtonType = UserButtonTypes.Text
+                        u.ButtonType = UserButtonTypes.DragDropTarget
                         u.NoButton = True
                     Case "button"
-                        u.ButtonType = UserButtonTypes.Button
+                        u.ButtonType = UserButtonTypes.ActionButton
                     Case "title"
                         u.ButtonType = UserButtonTypes.TitleBar
                     Case "nbtitle"
@@ -326,24 +324,24 @@ Public Class ClassJob
                         u.ButtonType = UserButtonTypes.ClipboardMonitor
                 End Select
             End If
-            s = GetOption(t, "width")
+            value = GetOption(token, "width")
             ' Widths below 3 are raised to 3. For example, "width=1" or a non-numeric width gives
             ' 3.
-            If s > "" Then u.Width = CInt(Math.Max(3, Val(s)))
-            s = GetOption(t, "match")
-            If s > "" Then u.Match = s
-            s = GetOption(t, "tip")
-            If s > "" Then u.Tip = s
-            s = GetOption(t, "library")
-            If s > "" Then u.Library = s
-            s = GetOption(t, "doctype")
-            If s > "" Then u.DocType = s
-            s = GetOption(t, "parsevalue")
-            If s > "" Then
-                u.ParseValue = s
+            If value > "" Then u.Width = CInt(Math.Max(3, Val(value)))
+            value = GetOption(token, "match")
+            If value > "" Then u.Match = value
+            value = GetOption(token, "tip")
+            If value > "" Then u.Tip = value
+            value = GetOption(token, "library")
+            If value > "" Then u.Library = value
+            value = GetOption(token, "doctype")
+            If value > "" Then u.DocType = value
+            value = GetOption(token, "parsevalue")
+            If value > "" Then
+                u.ParseValue = value
             Else
                 ' A bare "parsevalue" token yields "" from GetOption, so it is stored as "*".
-                If t.ToLower = "parsevalue" Then u.ParseValue = "*"
+                If token.ToLower = "parsevalue" Then u.ParseValue = "*"
             End If
         Loop
         Me.Buttons.Add(u)
@@ -352,29 +350,29 @@ Public Class ClassJob
         Dim g = MyFormMonitor.CreateGraphics
         Dim r() As Control = {}
         For Each b As UserButton In Me.Buttons
-            Dim but0 As Button
+            Dim btn As Button
             Dim sze As System.Drawing.SizeF
             Select Case b.ButtonType
-                Case UserButtonTypes.Button
-                    but0 = New Button
-                    but0.Tag = b
-                    but0.Text = b.Caption
-                    but0.Anchor = AnchorStyles.Bottom
-                    sze = g.MeasureString(but0.Text, MyFormMonitor.Font)
+                Case UserButtonTypes.ActionButton
+                    btn = New Button
+                    btn.Tag = b
+                    btn.Text = b.Caption
+                    btn.Anchor = AnchorStyles.Bottom
+                    sze = g.MeasureString(btn.Text, MyFormMonitor.Font)
                     ' With a width option, the size comes from that many "X" characters instead of
                     ' the caption. For example, width 10 measures "XXXXXXXXXX".
                     If b.Width > 0 Then
                         sze = g.MeasureString(New String("X"c, b.Width), MyFormMonitor.Font)
                     End If
-                    but0.Width = CInt(sze.Width * 1.5)
-                    but0.Height = CInt(sze.Height * 1.75)
+                    btn.Width = CInt(sze.Width * 1.5)
+                    btn.Height = CInt(sze.Height * 1.75)
                     ' The array grows by one slot per control.
                     ReDim Preserve r(0 To r.Length)
-                    r(r.Length - 1) = but0
-                Case UserButtonTypes.ClipboardMonitor, UserButtonTypes.Text, UserButtonTypes.TitleBar
+                    r(r.Length - 1) = btn
+                Case UserButtonTypes.ClipboardMonitor, UserButtonTypes.DragDropTarget, UserButtonTypes.TitleBar
                     Dim gb As New GroupBox
-                    Dim t As New TextBox
-                    Dim s As New Button
+                    Dim tb As New TextBox
+                    Dim arrowButton As New Button
                     gb.Text = b.Caption
                     gb.Tag = b
                     gb.Dock = DockStyle.Bottom
@@ -384,7 +382,7 @@ Public Class ClassJob
                         sze = g.MeasureString(New String("X"c, b.Width), MyFormMonitor.Font)
                     End If
                     gb.Width = CInt(sze.Width * 1.5)
-                    With t
+                    With tb
                         .Left = gb.DisplayRectangle.Left
                         .Top = gb.DisplayRectangle.Top
                         ' The text box fills the group box minus its left margin on both sides.
@@ -392,23 +390,23 @@ Public Class ClassJob
                         .Height = CInt(sze.Height * 1.75)
                         .AllowDrop = True
                     End With
-                    gb.Controls.Add(t)
+                    gb.Controls.Add(tb)
                     ' The height is set before the button is added, and the button has the text
                     ' box's height, so it fits.
-                    gb.Height = t.Top + t.Height + 3
+                    gb.Height = tb.Top + tb.Height + 3
                     If Not b.NoButton Then
-                        With s
+                        With arrowButton
                             .Text = ">"
                             .Width = CInt(g.MeasureString(">", MyFormMonitor.Font).Width * 1.5)
-                            .Height = t.Height
+                            .Height = tb.Height
                             ' The text box gives up the button's width plus a 3-pixel gap.
-                            t.Width = CInt(t.Width - s.Width - 3)
-                            .Top = t.Top
-                            .Left = t.Left + t.Width + 3
+                            tb.Width = tb.Width - arrowButton.Width - 3
+                            .Top = tb.Top
+                            .Left = tb.Left + tb.Width + 3
                             ' Both the group box and its ">" button carry the UserButton in Tag.
                             .Tag = b
                         End With
-                        gb.Controls.Add(s)
+                        gb.Controls.Add(arrowButton)
                     End If
                     ReDim Preserve r(0 To r.Length)
                     r(r.Length - 1) = gb
@@ -423,9 +421,7 @@ Public Class ClassJob
     ''' with opt matches.
     ''' </summary>
     Private Function GetOption(ByVal token As String, ByVal opt As String) As String
-        Dim s = ""
-        Dim l = LCase(token)
-        If l.StartsWith(opt) Then
+        If LCase(token).StartsWith(opt) Then
             token = Trim(Mid(token, Len(opt) + 1))
             ' Leading "=", quotes and spaces, and trailing quotes and spaces, are removed, then \"
             ' becomes a quote. For example, tip="a \"b\" c" gives a "b" c. An empty value returns

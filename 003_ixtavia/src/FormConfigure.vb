@@ -68,7 +68,7 @@ Public Class FormConfigure
   MsgBox(My.User.Name, , GetMsg("FormConfigure", "msgUserName", "")) : End Sub
 
  Private Sub ButtonHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonHelp.Click
-  Help.ShowHelp(DirectCast(Me, Control), HelpFile, HelpNavigator.Topic, "/Configuration.htm") : End Sub
+  Help.ShowHelp(Me, HelpFile, HelpNavigator.Topic, "/Configuration.htm") : End Sub
 
  Private Sub TextBoxServerAddress_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxServerAddress.GotFocus
   ' Placing the tip Height + 2 pixels down puts it just below the box.

@@ -217,48 +217,48 @@ Public Class FormWindow
     Private Sub OnButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ButtonClick
 
         Dim server As String = My.Settings.ServerAddress
-        Dim docstr, lookupstr, pagestr, title As String
+        Dim docstr, panelContent, pagestr, message As String
         Dim ipnum As Integer = MonitorHwnd
         docstr = ""
-        lookupstr = ""
+        panelContent = ""
         pagestr = ""
 
         Dim b As Button = CType(sender, Button)
         Dim ub As ClassJob.UserButton = CType(b.Tag, ClassJob.UserButton)
-        Dim title1 As String = ""
-        Dim captval As String = ""
+        Dim selectedText As String = ""
+        Dim panelName As String = ""
         Select Case ub.ButtonType
             Case ClassJob.UserButtonTypes.DragDropTarget, ClassJob.UserButtonTypes.TitleBar, ClassJob.UserButtonTypes.ClipboardMonitor
                 ' For a field button, the title is the text in its sibling text box, not the
                 ' button's caption.
-                title1 = b.Parent.Controls(0).Text
+                selectedText = b.Parent.Controls(0).Text
             Case ClassJob.UserButtonTypes.ActionButton
-                title1 = b.Text
+                selectedText = b.Text
         End Select
 
-        Dim tb1 As TabControl = PanelForms.Controls.Item("Tabs")
-        If tb1.Visible Then
+        Dim tabs As TabControl = PanelForms.Controls.Item("Tabs")
+        If tabs.Visible Then
             Dim pg As TabPage
-            For Each pg In tb1.TabPages
+            For Each pg In tabs.TabPages
 
-                lookupstr &= "[" & pg.Text & "]" & vbCrLf
+                panelContent &= "[" & pg.Text & "]" & vbCrLf
                 Dim pan As FlowLayoutPanel = pg.Controls(0)
-                lookupstr &= PanelData(pan)
+                panelContent &= PanelData(pan)
 
             Next
-            captval = tb1.SelectedTab.Text
+            panelName = tabs.SelectedTab.Text
         Else
             Dim pan As FlowLayoutPanel = PanelForms.Controls.Item("OnePanel")
-            lookupstr = "[*]" & vbCrLf
-            lookupstr &= PanelData(pan)
-            captval = "*"
+            panelContent = "[*]" & vbCrLf
+            panelContent &= PanelData(pan)
+            panelName = "*"
         End If
 
 
-        HTTPClient.RunJob(MyJob, ub, lookupstr, title1, captval)
-        title = Replace(GetMsg("Main", "msgPost", ""), "@title", title1)
-        title = Replace(title, "@button", ub.Caption)
-        MyFormMonitor.LogMsg(title)
+        HTTPClient.RunJob(MyJob, ub, panelContent, selectedText, panelName)
+        message = Replace(GetMsg("Main", "msgPost", ""), "@title", selectedText)
+        message = Replace(message, "@button", ub.Caption)
+        MyFormMonitor.LogMsg(message)
 
     End Sub
     Public Sub New()
@@ -274,8 +274,7 @@ Public Class FormWindow
     ''' </summary>
     Private Sub FormWindow_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If Me.Visible And e.CloseReason = CloseReason.UserClosing Then
-            Dim msg As String = GetMsg("Main", "msgVerifyCloseWindow", "")
-            If MsgBox(msg, MsgBoxStyle.YesNo, QuestionTitle) = MsgBoxResult.Yes Then
+            If MsgBox(GetMsg("Main", "msgVerifyCloseWindow", ""), MsgBoxStyle.YesNo, QuestionTitle) = MsgBoxResult.Yes Then
                 MyJob.InActive = True
                 Me.Visible = False
             End If
@@ -325,9 +324,7 @@ Public Class FormWindow
 
 
         If My.Settings.LogDetail Then
-            Dim m As String
-            m = GetMsg("Main", "msgClipboardChanged", "") & " """ & s & """, " & MyJob.Name
-            MyFormMonitor.LogMsg(m)
+            MyFormMonitor.LogMsg(GetMsg("Main", "msgClipboardChanged", "") & " """ & s & """, " & MyJob.Name)
         End If
 
         UpdateAllPanels(s, ClassJob.UserButtonTypes.ClipboardMonitor)
@@ -518,7 +515,7 @@ Public Class FormWindow
 
     Private Sub UpdateAllLookups(ByVal docid As String)
         ' check for a button that does lookup
-        Dim tb1 As TabControl = PanelForms.Controls.Item("Tabs")
+        Dim tabs As TabControl = PanelForms.Controls.Item("Tabs")
         ' Three parallel arrays, one entry per lookup field, all indexed by libs.Length - 1.
         Dim libs() As String = {}
         Dim doctypes() As String = {}
@@ -526,9 +523,9 @@ Public Class FormWindow
         ' With On Error Resume Next, a failing statement here is skipped and execution continues
         ' with the next one.
         On Error Resume Next
-        If tb1.Visible Then
+        If tabs.Visible Then
             Dim pg As TabPage
-            For Each pg In tb1.TabPages
+            For Each pg In tabs.TabPages
 
                 Dim pan As FlowLayoutPanel = pg.Controls(0)
                 For Each c As Control In pan.Controls
@@ -575,9 +572,9 @@ Public Class FormWindow
 
         ' A Nothing result from the server leaves every field unchanged.
         If ret Is Nothing Then Exit Sub
-        If tb1.Visible Then
+        If tabs.Visible Then
             Dim pg As TabPage
-            For Each pg In tb1.TabPages
+            For Each pg In tabs.TabPages
 
                 Dim pan As FlowLayoutPanel = pg.Controls(0)
                 For Each c As Control In pan.Controls
@@ -625,10 +622,10 @@ Public Class FormWindow
         If PanelForms.Controls.Count = 0 Then Exit Sub
         ' While hidden, incoming clipboard and title text is ignored.
         If Not Me.Visible Then Exit Sub
-        Dim tb1 As TabControl = PanelForms.Controls.Item("Tabs")
-        If tb1.Visible Then
+        Dim tabs As TabControl = PanelForms.Controls.Item("Tabs")
+        If tabs.Visible Then
             Dim pg As TabPage
-            For Each pg In tb1.TabPages
+            For Each pg In tabs.TabPages
                 Dim pan As FlowLayoutPanel = pg.Controls(0)
                 UpdatePanel(pan, txt, source, pg.Text)
             Next
@@ -742,9 +739,7 @@ Public Class FormWindow
         End If
 
         If My.Settings.LogDetail Then
-            Dim m As String
-            m = GetMsg("Main", "msgTitleChanged", "") & " """ & desc & """, " & MyJob.Name
-            MyFormMonitor.LogMsg(m)
+            MyFormMonitor.LogMsg(GetMsg("Main", "msgTitleChanged", "") & " """ & desc & """, " & MyJob.Name)
         End If
 
         UpdateAllPanels(desc, ClassJob.UserButtonTypes.TitleBar)
@@ -754,11 +749,11 @@ Public Class FormWindow
     Private Function HaveMonitorType(ByVal btntype As ClassJob.UserButtonTypes)
         System.Diagnostics.Debug.Print(MyJob.Name)
         Try
-            Dim tb1 As TabControl = PanelForms.Controls.Item("Tabs")
+            Dim tabs As TabControl = PanelForms.Controls.Item("Tabs")
             If PanelForms.Controls.Item("OnePanel") Is Nothing Then ' no tabs
-                System.Diagnostics.Debug.Print("tabs " & tb1.TabPages.Count.ToString)
+                System.Diagnostics.Debug.Print("tabs " & tabs.TabPages.Count.ToString)
                 Dim pg As TabPage
-                For Each pg In tb1.TabPages
+                For Each pg In tabs.TabPages
                     Dim pan As FlowLayoutPanel = pg.Controls(0)
                     For Each c As Control In pan.Controls
                         Dim b As ClassJob.UserButton = c.Tag
@@ -875,10 +870,9 @@ Public Class FormWindow
         ' 1252. Characters outside that code page come out as '?'.
         If s = "" Then
                 s = Clipboard.GetText(TextDataFormat.UnicodeText)
-                Dim uenc As Encoding = Encoding.Unicode
                 Dim iso As Byte() = Encoding.Convert(Encoding.Unicode, _
-                    Encoding.GetEncoding(1252), uenc.GetBytes(s))
-                s = Encoding.GetEncoding(1252).GetString(iso)
+                    isoLatin1, Encoding.Unicode.GetBytes(s))
+                s = isoLatin1.GetString(iso)
 
         End If
 
@@ -888,9 +882,7 @@ Public Class FormWindow
         End If
 
         If My.Settings.LogDetail Then
-            Dim m As String
-            m = GetMsg("Main", "msgClipboardChanged", "") & " """ & s & """, " & MyJob.Name
-            MyFormMonitor.LogMsg(m)
+            MyFormMonitor.LogMsg(GetMsg("Main", "msgClipboardChanged", "") & " """ & s & """, " & MyJob.Name)
         End If
 
 
@@ -926,9 +918,7 @@ Public Class FormWindow
         ' Empty titles are logged before the check below, but they are never applied to the
         ' fields.
         If My.Settings.LogDetail Then
-            Dim m As String
-            m = GetMsg("Main", "msgTitleChanged", "") & " """ & s & """, " & MyJob.Name
-            MyFormMonitor.LogMsg(m)
+            MyFormMonitor.LogMsg(GetMsg("Main", "msgTitleChanged", "") & " """ & s & """, " & MyJob.Name)
         End If
 
         If s = "" Then

@@ -185,7 +185,7 @@ Module Module1
     Public Sub NextElement(ByRef Text As String, ByRef itemname As String, ByVal dlm As String, Optional ByVal WithQuotes As Boolean = False)
         itemname = ""
         Dim inquotes As Boolean = False
-        Dim bl As Boolean = False
+        Dim inBraces As Boolean = False
         Text = Replace(Text, "\t", vbTab)
         Text = Replace(Text, "\n", vbCrLf)
         If dlm = "" Then
@@ -198,17 +198,17 @@ Module Module1
         End If
         ' An element starting with { keeps delimiters and quotes as plain text up to the closing
         ' }.
-        If Left(Text, 1) = "{" Then bl = True
+        If Left(Text, 1) = "{" Then inBraces = True
         Dim c As String
         While Text > ""
             c = Left(Text, 1)
             Text = Mid(Text, 2)
             Select Case c
                 Case dlm
-                    If inquotes = False And bl = False Then Exit While
+                    If inquotes = False And inBraces = False Then Exit While
                     itemname &= c
                 Case """"
-                    If bl = False Then
+                    If inBraces = False Then
                         inquotes = Not inquotes
                     End If
                     ' Quote marks only switch quoting on and off and are dropped unless WithQuotes
@@ -217,8 +217,8 @@ Module Module1
                         itemname &= c
                     End If
                 Case "}"
-                    If bl = True Then
-                        bl = False
+                    If inBraces = True Then
+                        inBraces = False
                     End If
                     itemname &= c
                 Case Else
@@ -233,10 +233,10 @@ Module Module1
     ''' as missing.
     ''' </summary>
     Public Function GetMsg(ByVal section As String, ByVal name As String, Optional ByVal defval As String = "") As String
-        Dim i = ReadINI(MsgsFile, section, name)
-        If i = "" Then i = ReadINI(EngMsgsFile, section, name)
-        If i = "" Then i = defval
-        Return i
+        Dim msg = ReadINI(MsgsFile, section, name)
+        If msg = "" Then msg = ReadINI(EngMsgsFile, section, name)
+        If msg = "" Then msg = defval
+        Return msg
     End Function
 
     Public Function ReadINI(ByVal filename As String, ByVal section As String, ByVal name As String, Optional ByVal defval As String = "") As String
@@ -280,14 +280,14 @@ Module Module1
                 ' Starts at 1 to skip the [section] header line.
                 For j As Integer = 1 To lines.Length - 1
                     If InStr(LCase(lines(j)), LCase(name) & "=") <> 1 Then Continue For
-                    Dim b As String = Mid(lines(j), InStr(lines(j), "=") + 1)
+                    Dim value As String = Mid(lines(j), InStr(lines(j), "=") + 1)
                     ' \\ is held aside while \n and \r are undone, so "\\n" gives back a
                     ' backslash and an n.
-                    b = Replace(b, "\\", Chr(0))
-                    b = Replace(b, "\n", vbLf)
-                    b = Replace(b, "\r", vbCr)
-                    b = Replace(b, Chr(0), "\")
-                    Return b
+                    value = Replace(value, "\\", Chr(0))
+                    value = Replace(value, "\n", vbLf)
+                    value = Replace(value, "\r", vbCr)
+                    value = Replace(value, Chr(0), "\")
+                    Return value
                 Next
             End If
             Return defval
@@ -359,16 +359,14 @@ Module Module1
     ''' preserved.
     ''' </summary>
     Public Function GetFile(ByVal filename As String) As String
-        Dim Enc As System.Text.Encoding = isoLatin1
         If File.Exists(filename) Then
-            Return Enc.GetString(File.ReadAllBytes(filename))
+            Return isoLatin1.GetString(File.ReadAllBytes(filename))
         End If
         Return ""
     End Function
 
     Public Sub PutFile(ByVal filename As String, ByVal content As String)
-        Dim Enc As System.Text.Encoding = isoLatin1
-        File.WriteAllBytes(filename, Enc.GetBytes(content))
+        File.WriteAllBytes(filename, isoLatin1.GetBytes(content))
     End Sub
 
     ''' <summary>
@@ -429,7 +427,7 @@ Module Module1
             f.Height = CInt(Val(p(3)))
             ' State 1 is Minimized, which is never restored. The default value uses it to leave
             ' the designer state alone.
-            If Val(p(4)) <> 1 Then
+            If Val(p(4)) <> FormWindowState.Minimized Then
                 f.WindowState = CInt(Val(p(4)))
             End If
             If f.WindowState = FormWindowState.Minimized Then
@@ -622,9 +620,7 @@ Module Module1
     End Function
 
     Private Sub HTTPClient_BadLogin() Handles HTTPClient.BadLogin
-        Dim s As String = GetMsg("Main", "msgBadLogin")
-
-        Module1.MyFormMonitor.ShowNotification(s, "")
+        Module1.MyFormMonitor.ShowNotification(GetMsg("Main", "msgBadLogin"), "")
     End Sub
 
     Private Sub HTTPClient_BadRuleFile(ByVal rulefilename As String) Handles HTTPClient.BadRuleFile
@@ -663,9 +659,7 @@ Module Module1
     End Sub
 
     Private Sub HTTPClient_NotLicensed() Handles HTTPClient.NotLicensed
-        Dim s As String = GetMsg("Main", "msgNotLicensed")
-
-        Module1.MyFormMonitor.ShowNotification(s, "")
+        Module1.MyFormMonitor.ShowNotification(GetMsg("Main", "msgNotLicensed"), "")
     End Sub
 
     ''' <summary>
