@@ -167,9 +167,9 @@ Public Class FormMain
     End Sub
 
     Private Sub btnBrowseServer_Click(sender As System.Object, e As System.EventArgs) Handles btnBrowseServer.Click
-        Dim port As String = ReadINI(HomeFolder & "\uf90d.ini", "apache", "port", "8284")
+        Dim port As String = ReadINI(HomeFolder & "\" & SERVERINI, "apache", "port", "8284")
         ' Only secure "1" gives https; any other value gives http. The port defaults to 8284.
-        OpenDocument(CStr(IIf(ReadINI(HomeFolder & "\uf90d.ini", "apache", "secure", "0") <> "1", "http://", "https://")) & _
+        OpenDocument(CStr(IIf(ReadINI(HomeFolder & "\" & SERVERINI, "apache", "secure", "0") <> "1", "http://", "https://")) & _
                                                                       "127.0.0.1" & _
                                                                       ":" & port)
     End Sub
@@ -300,11 +300,11 @@ Public Class FormMain
                 If info > "" Then
                     ' Rows are split on LF and fields on tab. A line with no tab, or one starting
                     ' with a tab, is skipped.
-                    Dim x() As String = info.Split(Chr(10))
-                    For j As Integer = 0 To x.Length - 1 Step 1
-                        If x(j).IndexOf(vbTab) > 0 Then
-                            Dim y() As String = x(j).Split(Chr(9))
-                            .Rows.Add(y)
+                    Dim lines() As String = info.Split(Chr(10))
+                    For j As Integer = 0 To lines.Length - 1 Step 1
+                        If lines(j).IndexOf(vbTab) > 0 Then
+                            Dim fields() As String = lines(j).Split(Chr(9))
+                            .Rows.Add(fields)
                         End If
                     Next
                 End If

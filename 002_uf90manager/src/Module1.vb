@@ -244,7 +244,7 @@ Module Module1
 
     End Function
 
-    Private LastReadFM As String
+    Private LastReadFileName As String
     Private LastReadBuf As String
 
     Function ReadINI(ByVal filename As String, ByVal section As String, ByVal name As String, Optional ByVal defval As String = "") As String
@@ -253,19 +253,18 @@ Module Module1
         Dim NewPos As Integer
         Dim lines() As String
         Dim line As Integer
-        Dim ret As String
 
         If File.Exists(filename) Then
-            If LastReadFM <> filename Then
+            If LastReadFileName <> filename Then
                 AllText = vbCrLf & GetFile(filename)
             Else
                 AllText = LastReadBuf
             End If
-            LastReadFM = filename
+            LastReadFileName = filename
             LastReadBuf = AllText
         Else
             AllText = vbCrLf & filename
-            LastReadFM = ""
+            LastReadFileName = ""
             LastReadBuf = ""
         End If
 
@@ -288,8 +287,7 @@ Module Module1
                 For line = 1 To lines.Length - 1
                     If InStr(LCase(lines(line)), LCase(name) & "=") = 1 Then
                         ' \\ is held aside while \n and \r are undone, so "\\n" gives back a backslash and an n
-                        ret = Replace(Replace(Replace(Replace(Mid(lines(line), InStr(lines(line), "=") + 1), "\\", Chr(0)), "\n", vbLf), "\r", vbCr), Chr(0), "\")
-                        ReadINI = ret
+                        ReadINI = Replace(Replace(Replace(Replace(Mid(lines(line), InStr(lines(line), "=") + 1), "\\", Chr(0)), "\n", vbLf), "\r", vbCr), Chr(0), "\")
                         Exit Function
                     End If
                 Next
@@ -362,7 +360,7 @@ Module Module1
 
         PutFile(filename, AllText)
         ' the next ReadINI reads the file as written
-        LastReadFM = ""
+        LastReadFileName = ""
 
     End Sub
 
@@ -372,19 +370,15 @@ Module Module1
 
     Function GetFile(ByVal filename As String) As String
 
-        Dim encoding As Encoding = isoLatin1
-
         If File.Exists(filename) Then
-            Return encoding.GetString(File.ReadAllBytes(filename))
+            Return isoLatin1.GetString(File.ReadAllBytes(filename))
         Else
             Return ""
         End If
 
     End Function
     Sub PutFile(ByVal filename As String, ByVal content As String)
-        Dim encoding As Encoding = isoLatin1
-
-        File.WriteAllBytes(filename, encoding.GetBytes(content))
+        File.WriteAllBytes(filename, isoLatin1.GetBytes(content))
 
     End Sub
 
@@ -465,7 +459,7 @@ Module Module1
             f.Top = Val(wSetarray(1))
             f.Width = Val(wSetarray(2))
             f.Height = Val(wSetarray(3))
-            If Val(wSetarray(4)) <> 1 Then f.WindowState = Val(wSetarray(4))
+            If Val(wSetarray(4)) <> FormWindowState.Minimized Then f.WindowState = Val(wSetarray(4))
             If f.WindowState = FormWindowState.Minimized Then
                 f.WindowState = FormWindowState.Normal
             End If
@@ -501,8 +495,8 @@ Module Module1
                 Dim Tn As String
                 Tn = TypeName(Container).ToLower
                 If Tn = "toolstripbutton" Then
-                    Dim ToolStripButton1 As New ToolStripButton
-                    ToolStripButton1.ToolTipText = ToolTip
+                    Dim tb As New ToolStripButton
+                    tb.ToolTipText = ToolTip
                 End If
 
             End If
@@ -1072,11 +1066,11 @@ Module Module1
     '========================================================================================
 
     Public Function IsServerRunning() As Boolean
-        Return (Process.GetProcessesByName(Replace("uf90drun.exe", ".exe", "")).Length > 0)
+        Return (Process.GetProcessesByName(Replace(RUNTIME, ".exe", "")).Length > 0)
     End Function
     Public Sub StartServer()
         If IsService() Then
-            Shell(ComSpec & " /c net start """ & "UnForm_9.0" & """", AppWinStyle.Hide, True)
+            Shell(ComSpec & " /c net start """ & SERVICENAME & """", AppWinStyle.Hide, True)
         Else
             RunProgram("uflist.pv", New String() {})
         End If
@@ -1084,9 +1078,9 @@ Module Module1
     Public Sub StopServer()
 
         If IsService() Then
-            Shell(ComSpec & " /c net stop """ & "UnForm_9.0" & """", AppWinStyle.Hide, True)
+            Shell(ComSpec & " /c net stop """ & SERVICENAME & """", AppWinStyle.Hide, True)
         Else
-            File.Create(HomeFolder + "\uf90d.die").Close()
+            File.Create(HomeFolder + "\" + DIEFILE).Close()
             Threading.Thread.Sleep(3000)
         End If
     End Sub
@@ -1120,7 +1114,7 @@ Module Module1
         If IsServerRunning() Then
             StopServer()
         End If
-        Shell(QUOTE + HomeFolder + "\rt\uf90drun.exe" + QUOTE + " -u " + " """ & "UnForm_9.0" & """", AppWinStyle.Hide, True)
+        Shell(QUOTE + HomeFolder + "\rt\" + RUNTIME + QUOTE + " -u " + " """ & SERVICENAME & """", AppWinStyle.Hide, True)
     End Sub
 
     Public Sub InstallService(ByVal user As String, ByVal password As String)
@@ -1132,13 +1126,13 @@ Module Module1
         Dim cmd As String
 
         cmd = ""
-        cmd = QUOTE + HomeFolder + "\rt\uf90drun.exe" + QUOTE
+        cmd = QUOTE + HomeFolder + "\rt\" + RUNTIME + QUOTE
 
         cmd = cmd + " -i "
         cmd = cmd + QUOTE + HomeFolder + "\rt\uf90drun.ini" + QUOTE
 
-        cmd = cmd + " """ & "UnForm_9.0" & """"
-        cmd = cmd + " """ & "UnForm 9.0 Server" & """"
+        cmd = cmd + " """ & SERVICENAME & """"
+        cmd = cmd + " """ & SERVICEDESC & """"
 
         cmd = cmd + " " & "1 "
 
@@ -1160,7 +1154,7 @@ Module Module1
         Dim ServiceString As String
         'the service's display name, read from the registry
 
-        ServiceString = Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\UnForm_9.0",
+        ServiceString = Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Services\" & SERVICENAME,
                                           "DisplayName", "")
 
         If ServiceString > "" Then
@@ -1227,10 +1221,10 @@ Module Module1
         Dim result As String = ""
         Dim resultline As String = ""
         Dim myprocs() As Process = Process.GetProcessesByName("uf90drun")
-        Dim oldprocs() As Process = Process.GetProcessesByName("httpd")
+        Dim httpdProcs() As Process = Process.GetProcessesByName("httpd")
         Dim mySS() As Process = Process.GetProcessesByName("uf90ss")
 
-        For Each P As Process In oldprocs
+        For Each P As Process In httpdProcs
 
             Try
                 If P.MainModule.FileName.ToLower.StartsWith(HomeFolder.ToLower) Then
@@ -1271,11 +1265,11 @@ Module Module1
                     Dim searcher As New System.Management.ManagementObjectSearcher(
                             "SELECT CommandLine FROM Win32_Process WHERE ProcessID=" & P.Id.ToString)
 
-                    For Each process1 As System.Management.ManagementObject In searcher.Get()
+                    For Each wmiProcess As System.Management.ManagementObject In searcher.Get()
                         'NOTE: the ByRef means this function will modify the CommandLine attribute
                         'storing the result there (usually as a shorter name
                         'if it recognizes it
-                        ProcessMap.Add(P.Id, InfoFromCommandLine(process1("CommandLine")))
+                        ProcessMap.Add(P.Id, InfoFromCommandLine(wmiProcess("CommandLine")))
 
                     Next
                     searcher.Dispose()
