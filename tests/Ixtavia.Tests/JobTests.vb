@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' One test per job X1..X9, each starting ixtavia as a user does, against the ixserver stand-in.
+' One test per job, each starting ixtavia as a user does, against the ixserver stand-in.
 <Collection("desk")>
 Public Class JobTests
     Private D As Desk
@@ -29,7 +29,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X1_ConfigureUntilSaved_PasswordEncrypted_CancelEnds_Windows()
+    Public Sub ConfigureUntilSaved_PasswordEncrypted_CancelEnds_Windows()
         Dim h As String = D.NewHome("login", "")
         D.StartIx(h)
         Dim w As String = D.Window("^Configuration$")
@@ -58,7 +58,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X2_Connect_NotifiesAndSendsSessionCookie()
+    Public Sub Connect_NotifiesAndSendsSessionCookie()
         Dim mark As Integer = D.Requests().Length
         Dim h As String = Started()
         Assert.Contains("Connected to " & D.Url, Desk.Log(h))
@@ -67,7 +67,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X3_RuleFile_FromServerIni_SplitIntoJobs()
+    Public Sub RuleFile_FromServerIni_SplitIntoJobs()
         Dim log As String = Desk.Log(Started())
         Assert.Contains("Loaded rule file ix.rules", log)
         Assert.Contains("invoice: 0,1 ""~^ixjob""", log)
@@ -76,7 +76,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X4_JobWindowFollowsForeground_ClosedStaysAway()
+    Public Sub JobWindowFollowsForeground_ClosedStaysAway()
         Started()
         D.Over("^ixjob-a$")
         D.Window("^Invoice lookup$")
@@ -94,7 +94,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X5_FieldsTakeCopiesTitleLookupsAndParsevalue()
+    Public Sub FieldsTakeCopiesTitleLookupsAndParsevalue()
         Dim h As String = Started()
         D.Over("^ixjob-a$")
         D.Window("^Invoice lookup$")
@@ -110,7 +110,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X5_TextDroppedOnField_SentWithJob()
+    Public Sub TextDroppedOnField_SentWithJob()
         Started()
         D.Over("^ixjob-a$")
         D.Over("^Invoice lookup$", 300, 10)
@@ -123,7 +123,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X6_RunJob_PdfMessageErrorUnknown()
+    Public Sub RunJob_PdfMessageErrorUnknown()
         Dim h As String = Started()
         D.Over("^ixjob-a$")
         D.Window("^Invoice lookup$")
@@ -144,7 +144,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X7_LockHelpBrowse()
+    Public Sub LockHelpBrowse()
         Dim h As String = Started()
         D.Over("^ixjob-a$")
         Dim w As String = D.Window("^Invoice lookup$")
@@ -164,7 +164,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X8_NotificationsWhenEnabled_LogDetail()
+    Public Sub NotificationsWhenEnabled_LogDetail()
         Started()
         D.Window("^Loaded rule file ix.rules$")
         D.StopIx()
@@ -179,7 +179,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub X9_SecondStartEnds()
+    Public Sub SecondStartEnds()
         Dim h As String = Started()
         Dim second As Process = D.StartIx(h, True)
         Assert.True(second.WaitForExit(15000))

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-' One test per job of ../shared/JOBS.md (M1..M7), run as a user runs the manager.
+' One test per job, run as a user runs the manager.
 Public Class JobTests
     Implements IClassFixture(Of Stage)
     Private ReadOnly S As Stage
@@ -11,7 +11,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M1_StartupCopiesDefaultsAndWritesMessages()
+    Public Sub StartupCopiesDefaultsAndWritesMessages()
         Dim h As String = S.NewHome()
         File.WriteAllText(h & "/uf90d.ini", "[apache]" & vbCrLf & "port=9999" & vbCrLf)
         S.Manager(h, "-stop")
@@ -24,7 +24,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M2_AcceptRecordsTheLicenceAcceptance()
+    Public Sub AcceptRecordsTheLicenceAcceptance()
         Dim h As String = S.NewHome()
         Dim g As Gui = S.Gui(h)
         g.Click(567, 416)
@@ -33,7 +33,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M3_DemoAndServerActivationsAreRefused()
+    Public Sub DemoAndServerActivationsAreRefused()
         Dim h As String = S.NewHome(True)
         Dim g As Gui = S.Gui(h)
         g.Click(79, 43)
@@ -48,7 +48,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M4_StartStopAndSwitches()
+    Public Sub StartStopAndSwitches()
         Dim h As String = S.NewHome(True)
         Dim g As Gui = S.Gui(h)
         g.Click(20, 16)
@@ -81,7 +81,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M5_StatusListsTheServerProcesses()
+    Public Sub StatusListsTheServerProcesses()
         Dim h As String = S.NewHome(licensed:=True)
         HomeFolder = h
         S.Manager(h, "-start")
@@ -94,7 +94,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M6_ServiceInstallAndUninstall()
+    Public Sub ServiceInstallAndUninstall()
         Dim h As String = S.NewHome(True, True)
         Dim net As String = "mono " & S.Root & "/stubs/net/bin/Debug/net48/net.exe stop UnForm_9.0"
         Try
@@ -122,7 +122,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub M7_ToolbarOpensAddressManualAndVersion()
+    Public Sub ToolbarOpensAddressManualAndVersion()
         Dim h As String = S.NewHome(True, True)
         File.WriteAllText(h & "/uf90d.ini", "[apache]" & vbCrLf & "port=9443" & vbCrLf & "secure=1" & vbCrLf)
         S.Manager(h, "-start")

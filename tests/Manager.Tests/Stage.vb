@@ -75,6 +75,8 @@ Public Class Stage
     Public Function Gui(home As String) As Gui
         If Last IsNot Nothing AndAlso Not Last.HasExited Then Last.Kill()
         Assert.True(WaitFor(Function() Windows("Document Server") = 0))
+        ' A pointer left over the toolbar of the last window would eat the new window's first click.
+        Run("xdotool", "mousemove 0 0")
         Dim g As New Gui With {.S = Me}
         Dim psi As New ProcessStartInfo("bash", Root & "/stubs/home/home.sh " & home & " run") With {.UseShellExecute = False}
         psi.EnvironmentVariables("LICPORT") = Port.ToString

@@ -191,7 +191,7 @@ Public Class SsTransactionTests
     End Function
 
     <Fact>
-    Public Sub S2_MagickConvertsByTemplate()
+    Public Sub MagickConvertsByTemplate()
         Dim Png As String = Srv.Made("convert -size 40x30 xc:red in.png", "in.png")
         Dim R As Byte() = Srv.Ask(Magick(Png, "in.png", "gif", "-density %gx%g -depth %d %i -resize %xx%y! %o", 20, 15))
         Assert.Equal("GIF8", Ss.L1.GetString(R, 0, 4))
@@ -203,7 +203,7 @@ Public Class SsTransactionTests
     End Sub
 
     <Fact>
-    Public Sub S3_GhostscriptRendersPdf()
+    Public Sub GhostscriptRendersPdf()
         Dim Pg = Ss.Pages(Srv.Ask(Gs(Pdf(), "pnggray", "1", 36)))
         Assert.Equal({"72x36", "72x36"}, Pg.Select(AddressOf Size))
         Dim R As Byte() = Srv.Ask(Gs(Ss.L1.GetString(Ionic.Zlib.ZlibStream.CompressBuffer(Ss.L1.GetBytes(Pdf()))), "png16m", "0", 72, 100, "1", "2"))
@@ -213,13 +213,13 @@ Public Class SsTransactionTests
     End Sub
 
     <Fact>
-    Public Sub S4_TextBecomesBitmap()
+    Public Sub TextBecomesBitmap()
         Assert.Equal("200x60x24", Size(Srv.Ask(Txt("Hello", 200, 60, "blue", "0"))))
         Assert.Equal("100x40x1", Size(Ionic.Zlib.ZlibStream.UncompressBuffer(Srv.Ask(Txt("Hi", 100, 40, "", "1")))))
     End Sub
 
     <Fact>
-    Public Sub S8_FrameInPiecesAndErrorReply()
+    Public Sub FrameInPiecesAndErrorReply()
         Dim Png As String = Srv.Made("convert -size 8x8 xc:red in8.png", "in8.png")
         Assert.Equal("8x8", Size(Srv.Ask(Magick(Png, "in8.png", "gif", "%i %o"), 42, 150)))
         ' A header length below the job field's 4 bytes fails in the parser, which answers with the job.
@@ -257,7 +257,7 @@ End Class
 <Collection("uf90ss jobs")>
 Public Class SsProgramTests
     <Fact>
-    Public Sub S1_StartRestartStopFromOtherProcesses()
+    Public Sub StartRestartStopFromOtherProcesses()
         Using S As New Ss
             Dim First As Process = S.Run("-start")
             Ss.Until(AddressOf S.Listening)
@@ -275,7 +275,7 @@ Public Class SsProgramTests
     End Sub
 
     <Fact>
-    Public Sub S11_InstallServiceThenNetStartStopThenUninstall()
+    Public Sub InstallServiceThenNetStartStopThenUninstall()
         Const Name As String = """UnForm 9.0 Support Server"""
         Using S As New Ss
             Try
@@ -318,7 +318,7 @@ Public Class SsWindowTests
     End Function
 
     <Fact>
-    Public Sub S9_LogTabShowsAndFollowsTheLog()
+    Public Sub LogTabShowsAndFollowsTheLog()
         Using S As New Ss, F As New FormMain
             Dim Log As String = Init(S) & "uf90ss.log"
             File.WriteAllText(Log, "first" & vbCrLf)
@@ -338,7 +338,7 @@ Public Class SsWindowTests
     End Sub
 
     <Fact>
-    Public Sub S10_ConfigTabLoadsDeletesSavesAndLinks()
+    Public Sub ConfigTabLoadsDeletesSavesAndLinks()
         Using S As New Ss, F As New FormMain
             Dim Ini As String = Init(S) & "config.ini"
             File.WriteAllText(Ini, "[Config]" & vbCrLf & "port=1234" & vbCrLf & "magick=/x/convert" & vbCrLf & "logdetail=1" & vbCrLf &
@@ -366,7 +366,7 @@ Public Class SsWindowTests
     End Sub
 
     <Fact>
-    Public Sub S12_PlacementAndCaptionsComeBack_HelpOpens()
+    Public Sub PlacementAndCaptionsComeBack_HelpOpens()
         Using S As New Ss, F1 As New FormMain, F2 As New FormMain
             Init(S)
             Module1.SettingsKeyRoot = "HKEY_CURRENT_USER\Software\uf90ss.Tests"
