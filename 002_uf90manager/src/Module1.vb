@@ -172,10 +172,9 @@ Module Module1
     '========================================================================================
     Sub NextElement(ByRef Text As String, ByRef itemname As String, ByVal dlm As String, Optional ByVal WithQuotes As Boolean = False)
 
-        Dim ch, res As String
+        Dim ch As String
         Dim InQuotes As Boolean
         Dim InBraces As Boolean
-        Dim TextLength As Integer
 
         itemname = ""
         InQuotes = False
@@ -434,7 +433,6 @@ Module Module1
 
         Dim wSettings As String
         Dim R As RegistryKey
-        Dim needsave As Boolean
 
         Dim scw As Integer
         Dim sch As Integer
