@@ -336,7 +336,7 @@ Public Module Module1
         Dim tmp As String
         Dim p As Integer
         Dim i As Integer
-        Dim AT As String()
+        Dim lines As String()
 
         SyncLock IniLock
             If System.IO.File.Exists(filename) Then
@@ -372,17 +372,17 @@ Public Module Module1
         End If
 
         If name > "" Then
-            AT = Split(part, vbCrLf)
-            If AT.Length > 0 Then
-                For i = 1 To AT.Length - 1
+            lines = Split(part, vbCrLf)
+            If lines.Length > 0 Then
+                For i = 1 To lines.Length - 1
                     ' Keys match case-insensitively, only at line start and only with "=" directly
                     ' after the name, so "port =" does not match "port"; the first matching line
                     ' wins.
-                    If InStr(LCase(AT(i)), LCase(name) & "=") = 1 Then
+                    If InStr(LCase(lines(i)), LCase(name) & "=") = 1 Then
                         ' Everything after the first "=" is the value, with the \n, \r and \\
                         ' escapes written by WriteINI undone; \\ is held aside first, so "\\n"
                         ' gives back a backslash and an n.
-                        ReadINI = Replace(Replace(Replace(Replace(Mid(AT(i), InStr(AT(i), "=") + 1), "\\", Chr(0)), "\n", vbLf), "\r", vbCr), Chr(0), "\")
+                        ReadINI = Replace(Replace(Replace(Replace(Mid(lines(i), InStr(lines(i), "=") + 1), "\\", Chr(0)), "\n", vbLf), "\r", vbCr), Chr(0), "\")
                         Exit Function
                     End If
                 Next i
@@ -406,7 +406,7 @@ Public Module Module1
         Dim i As Integer
         Dim found As Boolean
         Dim first As String
-        Dim AT As String()
+        Dim lines As String()
 
         content = vbCrLf & GetFile(filename)
         first = ""
@@ -431,17 +431,17 @@ Public Module Module1
         End If
 
         If name > "" Then
-            AT = Split(part, vbCrLf)
+            lines = Split(part, vbCrLf)
             found = False
             ' Backslashes are doubled first so the \r and \n escapes added next are not themselves
             ' doubled.
             value = Replace(value, "\", "\\")
             value = Replace(value, vbCr, "\r")
             value = Replace(value, vbLf, "\n")
-            If AT.Length > 0 Then
-                For i = 1 To AT.Length - 1
-                    If InStr(LCase(AT(i)), LCase(name) & "=") = 1 Then
-                        AT(i) = name & "=" & value
+            If lines.Length > 0 Then
+                For i = 1 To lines.Length - 1
+                    If InStr(LCase(lines(i)), LCase(name) & "=") = 1 Then
+                        lines(i) = name & "=" & value
                         found = True
                         Exit For
                     End If
@@ -449,10 +449,10 @@ Public Module Module1
             End If
             ' A missing key is appended at the end of the section.
             If Not found Then
-                ReDim Preserve AT(AT.Length)
-                AT(AT.Length - 1) = name & "=" & value
+                ReDim Preserve lines(lines.Length)
+                lines(lines.Length - 1) = name & "=" & value
             End If
-            part = Join(AT, vbCrLf)
+            part = Join(lines, vbCrLf)
         Else
             ' With an empty name, the whole section body is replaced by value as given, without
             ' escaping.
