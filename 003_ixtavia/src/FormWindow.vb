@@ -698,6 +698,10 @@ Public Class FormWindow
             ' ignored.
             FullSize = True
             RestoreWindow(Me, MyJob.Name) ' reload to original size
+            ' Under Mono, a tab page that the roll-up in Load sized to no height stays unmapped when
+            ' it gets its height back. Hiding and showing it again maps it.
+            tabs = PanelForms.Controls.Item("Tabs")
+            If tabs.Visible AndAlso tabs.SelectedTab IsNot Nothing Then tabs.SelectedTab.Hide() : tabs.SelectedTab.Show()
 
 
         End If

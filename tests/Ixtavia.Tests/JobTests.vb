@@ -143,6 +143,19 @@ Public Class JobTests
         D.StopIx()
     End Sub
 
+    ' The unlocked window opens rolled up; once it expands, its named page shows the field.
+    <Fact>
+    Public Sub NamedPanelShownOnExpand_FieldRunsJob()
+        Dim h As String = Started()
+        D.Over("^ORDER 5001 Acme$")
+        D.Over("^Run desk$", 300, 10)
+        D.Copy("A-5001")
+        Desk.WaitFor(Function() Desk.Log(h).Contains("""A-5001"""))
+        D.Click("^>$")
+        Desk.WaitFor(Function() File.ReadAllText(D.Opened).Contains("/?fl=A-5001" & vbLf))
+        D.StopIx()
+    End Sub
+
     <Fact>
     Public Sub LockHelpBrowse()
         Dim h As String = Started()
